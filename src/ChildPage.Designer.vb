@@ -50,7 +50,7 @@ Partial Class ChildPage
             modes(0) = ListViewItemComparer.ComparerMode.String
             modes(1) = ListViewItemComparer.ComparerMode.String
             modes(2) = ListViewItemComparer.ComparerMode.DateTime
-            .Modes = modes
+            .ComparerModes = modes
         End With
 
         Me.lvRoot.ListViewItemSorter = Me.lvRootItemSorter

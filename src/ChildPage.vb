@@ -45,7 +45,7 @@ Public Class ChildPage
     ''' </summary>
     Private Sub lvRoot_ItemActivate(ByVal sender As Object, ByVal e As System.EventArgs)
         If CType(sender, ListView).SelectedItems.Count = 0 Then Exit Sub
-        _frmMain.tvwMain.SelectedNode = CType(_curNodeKeys.Item(CType(CType(sender, ListView).SelectedItems(0).Tag, String)), TreeNode)
+        _frmMain.tvCodeItems.SelectedNode = CType(_curNodeKeys.Item(CType(CType(sender, ListView).SelectedItems(0).Tag, String)), TreeNode)
     End Sub
 
     Private Sub ChildPage_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvRoot.KeyDown

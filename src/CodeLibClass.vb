@@ -56,7 +56,7 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
                     'add the button to the toolbar if necessary:
                     button = CType(toolBar.FindControl(, , BUTTON_CAPTION), CommandBarButton)
                     If button Is Nothing Then
-                        Dim addedCommand As EnvDTE.Command = commandObj.AddNamedCommand(gVariables.addInInstance, BUTTON_CAPTION, BUTTON_CAPTION, BUTTON_DESCRIPTION, True, , args, vsCommandStatus.vsCommandStatusSupported Or vsCommandStatus.vsCommandStatusEnabled)
+                        Dim addedCommand As EnvDTE.Command = commandObj.AddNamedCommand(gVariables.addInInstance, BUTTON_CAPTION, BUTTON_CAPTION, BUTTON_DESCRIPTION, True, 0, args, vsCommandStatus.vsCommandStatusSupported Or vsCommandStatus.vsCommandStatusEnabled)
 
                         Dim alphaBmp As Bitmap
                         Dim grf As Graphics

@@ -64,6 +64,7 @@ Partial Public Class CodeLibSQLVS
             ctlObj = hostCtl.HostUserControl( _
                                     System.Reflection.Assembly.GetExecutingAssembly.Location, "CodeLibSQLVS.CodeLibViewer")
             _CodeLibViewer = CType(ctlObj, CodeLibViewer)
+            AddHandler _CodeLibViewer.tbRoot.SelectedIndexChanged, AddressOf tabRoot_SelectedIndexChanged
             ViewerWindow.Visible = False
         Catch ex As Exception
         End Try
@@ -104,7 +105,7 @@ Partial Public Class CodeLibSQLVS
                 ContentsWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 Return
             Else
-                strProvider = frmConnMgr.ConnectionString
+                strProvider = frmConnMgr.connString
             End If
 
             frmConnMgr.Dispose()
@@ -190,9 +191,9 @@ Partial Public Class CodeLibSQLVS
         End With
 
         If Not curTabPage Is Nothing Then
-            If Not curTabPage.lvItems Is Nothing Then
-                curTabPage.lvItems.Items.Clear()
-                curTabPage.lvItems.Invalidate()
+            If Not curTabPage.lvRoot Is Nothing Then
+                curTabPage.lvRoot.Items.Clear()
+                curTabPage.lvRoot.Invalidate()
             End If
         End If
 
@@ -203,6 +204,195 @@ Partial Public Class CodeLibSQLVS
 
         RefreshCode()
 
+    End Sub
+
+    Public Overloads Sub OnLoad()
+
+        CreateViewer()
+        SetEditorOptions(_CodeLibViewer.tacCode)
+
+        ' The tool windows are docked into the main window's frame.
+        Connect.dock2IDE(ContentsWindow, applicationObject)
+        Connect.dock2IDE(ViewerWindow, applicationObject)
+        Connect.dock2IDE(SearchWindow, applicationObject)
+
+    End Sub
+
+    Private Sub SetupToolBar()
+
+        ' The toolbar gets its own images, in button order; the separator takes none.
+        Dim tbImages As New ImageList
+        tbImages.ColorDepth = ColorDepth.Depth32Bit
+        tbImages.ImageSize = New Size(16, 16)
+        tbImages.Images.Add(LoadImage("Connect"))
+        tbImages.Images.Add(LoadImage("Open"))
+        tbImages.Images.Add(LoadImage("Close"))
+        tbImages.Images.Add(LoadImage("Search"))
+        Me.ToolBar1.ImageList = tbImages
+        Me.tbbConnect.ImageIndex = 0
+        Me.tbbOpen.ImageIndex = 1
+        Me.tbbClose.ImageIndex = 2
+        Me.tbbSearch.ImageIndex = 3
+
+    End Sub
+
+    ''' <summary>
+    ''' Opens one library table: its page in the viewer and collTabPages, and a tree node under the
+    ''' root holding its items nested by ParentID. bOpen marks it open in CodeTable.
+    ''' </summary>
+    Private Sub AddTab(ByVal tableName As String, ByVal bOpen As Boolean)
+        Dim tPage As New ChildPage(Me)
+        Dim tnTable, tn As TreeNode
+        Dim items As New ArrayList
+        Dim row As Object()
+
+        tPage.Text = tableName
+        tPage.lvRoot.SmallImageList = imageList2
+        ' The page is current before it is added, because adding the first tab raises
+        ' SelectedIndexChanged.
+        curTabPage = tPage
+        strMDB = tableName
+        collTabPages.Add(tPage, tableName)
+        _CodeLibViewer.tbRoot.TabPages.Add(tPage)
+
+        tnTable = New TreeNode(tableName, 0, 0)
+        tnTable.Tag = 0
+        Me.tvCodeItems.Nodes(0).Nodes.Add(tnTable)
+
+        SqlComm = New SqlCommand("SELECT ID, ParentID, Description, bChild, DateAdded, Password FROM [Items" & tableName.Replace("]", "]]") & "] WHERE bDelete = 0 ORDER BY ParentID, ID", SqlConn)
+        SqlReader = SqlComm.ExecuteReader()
+        While SqlReader.Read
+            ' A child item is a leaf (images 5/6); any other item is a folder (image 2).
+            If CBool(SqlReader("bChild")) Then
+                tn = New TreeNode(SqlReader("Description").ToString, 5, 6)
+            Else
+                tn = New TreeNode(SqlReader("Description").ToString, 2, 2)
+            End If
+            tn.Tag = CInt(SqlReader("ID"))
+            tPage.curNodeKeys.Add(tn, CStr(tn.Tag))
+            If SqlReader("Password").ToString <> "" Then tPage.arrNodePass.Add(CInt(tn.Tag))
+            items.Add(New Object() {tn, SqlReader("ParentID").ToString, CBool(SqlReader("bChild")), SqlReader("DateAdded").ToString})
+        End While
+        SqlReader.Close()
+        SqlComm.Dispose()
+
+        ' Every node exists before any is placed, so a parent is found whatever the row order.
+        For Each row In items
+            tn = CType(row(0), TreeNode)
+            If tPage.curNodeKeys.Contains(CStr(row(1))) Then
+                CType(tPage.curNodeKeys(CStr(row(1))), TreeNode).Nodes.Add(tn)
+            Else
+                tnTable.Nodes.Add(tn)
+            End If
+            AddtoLV(tPage, tn, CBool(row(2)), CStr(row(3)))
+        Next
+
+        If bOpen Then
+            SqlComm = New SqlCommand("UPDATE [CodeTable] SET bCheck = 1, LastOpenTime = @LastOpenTime WHERE TableName = @TableName", SqlConn)
+            SqlComm.Parameters.AddWithValue("@LastOpenTime", DateTime.Now)
+            SqlComm.Parameters.AddWithValue("@TableName", tableName)
+            SqlComm.ExecuteNonQuery()
+            SqlComm.Dispose()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Closes the current table (bCurrent) or the named one: its tree node, its search results,
+    ''' its page. bUpdate marks it closed in CodeTable.
+    ''' </summary>
+    Private Sub RemoveTab(ByVal bUpdate As Boolean, ByVal tableName As String, ByVal bCurrent As Boolean)
+        Dim tPage As ChildPage
+
+        If bCurrent Then
+            tPage = curTabPage
+        Else
+            tPage = CType(collTabPages(tableName), ChildPage)
+        End If
+        tableName = tPage.Text
+
+        If bUpdate Then
+            SqlComm = New SqlCommand("UPDATE [CodeTable] SET bCheck = 0 WHERE TableName = @TableName", SqlConn)
+            SqlComm.Parameters.AddWithValue("@TableName", tableName)
+            SqlComm.ExecuteNonQuery()
+            SqlComm.Dispose()
+        End If
+
+        For Each tn As TreeNode In Me.tvCodeItems.Nodes(0).Nodes
+            If tn.Text = tableName Then
+                tn.Remove()
+                Exit For
+            End If
+        Next
+        DeleteFromLV(tableName)
+        collTabPages.Remove(tableName)
+        _CodeLibViewer.tbRoot.TabPages.Remove(tPage)
+        tPage.Dispose()
+
+        ' The page left selected becomes current; with none left the tree is rebuilt.
+        tbRootSelectedIndex = -1
+        tabRoot_SelectedIndexChanged(Me, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the selected node: the table pages for the root or a table, else the item's notes,
+    ''' code, files, dependencies and child nodes.
+    ''' </summary>
+    Private Sub RefreshCode()
+        Dim tn As TreeNode = Me.tvCodeItems.SelectedNode
+        Dim tPage As ChildPage
+        Dim table, dependencies As String
+
+        If tn Is Nothing OrElse tn.Tag Is Nothing Then
+            ShowTabCollection("tbRoot")
+            Exit Sub
+        End If
+
+        tPage = CType(collTabPages(Split(tn.FullPath, "\")(1)), ChildPage)
+        _CodeLibViewer.tbRoot.SelectedTab = tPage
+        curTabPage = tPage
+        strMDB = tPage.Text
+        If CInt(tn.Tag) = 0 Then
+            ShowTabCollection("tbRoot")
+            Exit Sub
+        End If
+
+        ClearViewer()
+        table = strMDB.Replace("]", "]]")
+
+        SqlComm = New SqlCommand("SELECT NotesText, Code, Dependencies FROM [Items" & table & "] WHERE ID = @ID", SqlConn)
+        SqlComm.Parameters.AddWithValue("@ID", CInt(tn.Tag))
+        SqlReader = SqlComm.ExecuteReader()
+        dependencies = ""
+        If SqlReader.Read Then
+            _CodeLibViewer.rtbNotes.Text = SqlReader("NotesText").ToString
+            _CodeLibViewer.tacCode.Text = SqlReader("Code").ToString
+            dependencies = SqlReader("Dependencies").ToString
+        End If
+        SqlReader.Close()
+        SqlComm.Dispose()
+
+        SqlComm = New SqlCommand("SELECT ID, FileName, DateModified, DateAdded, FileSize FROM [Files" & table & "] WHERE ItemID = @ItemID", SqlConn)
+        SqlComm.Parameters.AddWithValue("@ItemID", CInt(tn.Tag))
+        SqlReader = SqlComm.ExecuteReader()
+        While SqlReader.Read
+            AddtoLV(SqlReader("FileName").ToString, CInt(SqlReader("ID")), SqlReader("DateModified").ToString, SqlReader("DateAdded").ToString, CLng(Val(SqlReader("FileSize").ToString)))
+        End While
+        SqlReader.Close()
+        SqlComm.Dispose()
+
+        ' Dependencies holds item IDs of the same table, comma separated.
+        For Each id As String In dependencies.Split(","c)
+            If tPage.curNodeKeys.Contains(id.Trim) Then
+                _CodeLibViewer.lvDependencies.Items.Add(CType(tPage.curNodeKeys(id.Trim), TreeNode).Text)
+            End If
+        Next
+
+        For Each child As TreeNode In tn.Nodes
+            AddtoLV(child.Text, CInt(child.Tag))
+        Next
+
+        ShowTabCollection("tbContent")
+        SetUserState()
     End Sub
 
     Private Sub SetUserState(Optional ByVal db As String = "")
@@ -246,15 +436,15 @@ Partial Public Class CodeLibSQLVS
 
     Private Sub ClearViewer()
 
-        _CodeLibViewer.txtNotes.Clear()
-        _CodeLibViewer.txtCode.Text = ""
-        _CodeLibViewer.lvFiles.Items.Clear()
-        _CodeLibViewer.lvFiles.Invalidate()
+        _CodeLibViewer.rtbNotes.Clear()
+        _CodeLibViewer.tacCode.Text = ""
+        _CodeLibViewer.lvFile.Items.Clear()
+        _CodeLibViewer.lvFile.Invalidate()
         fileLVI = Nothing
-        _CodeLibViewer.lvLinks.Items.Clear()
-        _CodeLibViewer.lvLinks.Invalidate()
-        _CodeLibViewer.lvHistory.Items.Clear()
-        _CodeLibViewer.lvHistory.Invalidate()
+        _CodeLibViewer.lvDependencies.Items.Clear()
+        _CodeLibViewer.lvDependencies.Invalidate()
+        _CodeLibViewer.lvChildParent.Items.Clear()
+        _CodeLibViewer.lvChildParent.Invalidate()
 
     End Sub
 
@@ -354,7 +544,7 @@ Partial Public Class CodeLibSQLVS
                         ' if either lookup fails, the previous page and database are put back.
                         curTabPage = CType(collTabPages(strCurDB), ChildPage)
                         strMDB = curTabPage.Text
-                        Me.tvCodeItems.SelectedNode = CType(curTabPage.dTree(strNodeID), TreeNode)
+                        Me.tvCodeItems.SelectedNode = CType(curTabPage.curNodeKeys(strNodeID), TreeNode)
                     Catch ex As Exception
                         curTabPage = prevPage
                         strMDB = prevMDB
@@ -391,7 +581,7 @@ Partial Public Class CodeLibSQLVS
 
             ' The page is resolved again only when the tab index changes or the current page has
             ' no item list yet. An index of -1 means no tabs are open, so the tree is rebuilt.
-            If tPage.lvItems Is Nothing OrElse tbRootSelectedIndex <> _CodeLibViewer.tbRoot.SelectedIndex Then
+            If tPage.lvRoot Is Nothing OrElse tbRootSelectedIndex <> _CodeLibViewer.tbRoot.SelectedIndex Then
                 tbRootSelectedIndex = _CodeLibViewer.tbRoot.SelectedIndex
                 Try
                     curTabPage = CType(collTabPages(_CodeLibViewer.tbRoot.TabPages(tbRootSelectedIndex).Text), ChildPage)
@@ -421,7 +611,7 @@ Partial Public Class CodeLibSQLVS
 
     End Sub
 
-    Private Sub tvCodeItems_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs)
+    Private Sub tvCodeItems_BeforeExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewCancelEventArgs) Handles tvCodeItems.BeforeExpand
 
         ' The root node's FullPath has no backslash. For any other node, the second path segment
         ' is the page (table) name used below.
@@ -476,7 +666,7 @@ Partial Public Class CodeLibSQLVS
 
     End Sub
 
-    Private Sub tvCodeItems_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvCodeItems_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvCodeItems.AfterSelect
 
         RefreshCode()
 
@@ -485,7 +675,7 @@ Partial Public Class CodeLibSQLVS
 
     End Sub
 
-    Private Sub tvCodeItems_AfterExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvCodeItems_AfterExpand(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvCodeItems.AfterExpand
 
         ' The root has no Tag and keeps image 14. A Tag of 0 switches between images 1 and 0, a
         ' node with no children keeps 5/6, and other nodes switch between 3 and 2. AfterCollapse
@@ -508,7 +698,7 @@ Partial Public Class CodeLibSQLVS
 
     End Sub
 
-    Private Sub tvCodeItems_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub tvCodeItems_AfterCollapse(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvCodeItems.AfterCollapse
         If e.Node.Tag Is Nothing Then
             e.Node.ImageIndex = 14
             e.Node.SelectedImageIndex = 14
@@ -526,7 +716,7 @@ Partial Public Class CodeLibSQLVS
         End If
     End Sub
 
-    Private Sub tvCodeItems_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub tvCodeItems_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tvCodeItems.KeyDown
         Select Case e.KeyCode
             ' Navigation keys are swallowed while a search runs, because a selection change would
             ' fire AfterSelect and RefreshCode in the middle of the search.
@@ -536,7 +726,7 @@ Partial Public Class CodeLibSQLVS
     End Sub
 
     Private Sub AddtoLV(ByVal tmpPage As ChildPage, ByVal nodeItem As TreeNode, ByVal pr As Boolean, ByVal tb As String)
-        Dim tmp As ListViewItem = tmpPage.lvItems.Items.Add(nodeItem.Text)
+        Dim tmp As ListViewItem = tmpPage.lvRoot.Items.Add(nodeItem.Text)
 
         With tmp
             .Tag = nodeItem.Tag
@@ -574,7 +764,7 @@ Partial Public Class CodeLibSQLVS
     End Sub
 
     Private Sub AddtoLV(ByVal id_Item As String, ByVal tID As Integer)
-        With _CodeLibViewer.lvHistory
+        With _CodeLibViewer.lvChildParent
             Dim itm As ListViewItem = .Items.Add(id_Item)
 
             itm.Tag = tID
@@ -582,7 +772,7 @@ Partial Public Class CodeLibSQLVS
     End Sub
 
     Private Sub AddtoLV(ByVal nTitle As String, ByVal nId As Integer, ByVal dAdded As String, ByVal dExecute As String, ByVal lSize As Long)
-        With _CodeLibViewer.lvFiles.Items
+        With _CodeLibViewer.lvFile.Items
             fileLVI = .Add(nTitle)
 
             With fileLVI
@@ -618,18 +808,18 @@ Partial Public Class CodeLibSQLVS
         Dim pr As Boolean
         Dim tmpTxt As String
 
-        curTabPage.lvItems.BeginUpdate()
+        curTabPage.lvRoot.BeginUpdate()
 
-        For i As Integer = 0 To curTabPage.lvItems.Items.Count - 1
+        For i As Integer = 0 To curTabPage.lvRoot.Items.Count - 1
             ' The matching item is rebuilt from the node, keeping its table name and its image-5
             ' flag; pr is False unless that image was set.
-            If curTabPage.lvItems.Items(i).Tag.ToString = n.Tag.ToString Then
-                tmpTxt = curTabPage.lvItems.Items(i).SubItems(2).Text
+            If curTabPage.lvRoot.Items(i).Tag.ToString = n.Tag.ToString Then
+                tmpTxt = curTabPage.lvRoot.Items(i).SubItems(2).Text
 
-                If curTabPage.lvItems.Items(i).ImageIndex = 5 Then
+                If curTabPage.lvRoot.Items(i).ImageIndex = 5 Then
                     pr = True
                 End If
-                curTabPage.lvItems.Items(i).Remove()
+                curTabPage.lvRoot.Items(i).Remove()
 
                 AddtoLV(curTabPage, n, pr, tmpTxt)
 
@@ -637,10 +827,10 @@ Partial Public Class CodeLibSQLVS
             End If
         Next
 
-        curTabPage.lvItems.EndUpdate()
+        curTabPage.lvRoot.EndUpdate()
     End Sub
 
-    Private Sub tvCodeItems_Enter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tvCodeItems_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
         Dim listViewFocused As Boolean = CType(sender, ListView).Focused
 
         If listViewFocused = True Then
@@ -654,21 +844,21 @@ Partial Public Class CodeLibSQLVS
                 strMDB = curTabPage.Text
             End If
             Try
-                Me.tvCodeItems.SelectedNode = CType(curTabPage.dTree(CStr(tmpCurItem.Tag)), TreeNode)
+                Me.tvCodeItems.SelectedNode = CType(curTabPage.curNodeKeys(CStr(tmpCurItem.Tag)), TreeNode)
             Catch ex As Exception
                 MessageBox.Show(ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub
 
-    Private Sub SearchLVSelect(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SearchLVSelect(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibViewer.lvDoubleClick
         Dim tmp As ListView.SelectedListViewItemCollection
 
         tmp = CType(sender, ListView).SelectedItems
-        Me.tvCodeItems.SelectedNode = CType(curTabPage.dTree(CStr(tmp(0).Tag)), TreeNode)
+        Me.tvCodeItems.SelectedNode = CType(curTabPage.curNodeKeys(CStr(tmp(0).Tag)), TreeNode)
     End Sub
 
-    Private Sub tbVerify_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs)
+    Private Sub tbVerify_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
         ' Buttons are dispatched by the Tag strings set in the designer.
         Dim tpTag As String = CStr(e.Button.Tag)
 
@@ -699,11 +889,11 @@ Partial Public Class CodeLibSQLVS
         End If
 
         With New frmOpen
-            .lvTables.SmallImageList = imageList2
+            .ListView1.SmallImageList = imageList2
             .ShowDialog()
 
-            For i = 0 To .collSelNode.Count - 1
-                AddTab(.collSelNode(i).ToString(), True)
+            For i = 0 To .RetVal.Count - 1
+                AddTab(.RetVal(i).ToString(), True)
             Next
 
             .Dispose()
@@ -711,7 +901,7 @@ Partial Public Class CodeLibSQLVS
 
     End Sub
 
-    Private Sub tbbClose_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tbbClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles miClose.Click
 
         If collTabPages.Count > 0 Then RemoveTab(True, "", True)
 
@@ -746,7 +936,7 @@ Partial Public Class CodeLibSQLVS
             If Not SqlConn Is Nothing Then
                 SqlConn.Close()
             End If
-            strProvider = frmConnMgr.ConnectionString
+            strProvider = frmConnMgr.connString
             SetupTreeView()
             RefreshDB()
         End If

@@ -27,7 +27,7 @@ Public Class CodeLibSearch
         Me.lvSearchItemSorter = New ListViewItemComparer()
         With Me.lvSearchItemSorter
             'the first column is text
-            .ModeOfComparer = New ListViewItemComparer.ComparerMode() _
+            .ComparerModes = New ListViewItemComparer.ComparerMode() _
                 {ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.String, ListViewItemComparer.ComparerMode.DateTime}
         End With
         Me.lvSearch.ListViewItemSorter = Me.lvSearchItemSorter
@@ -56,7 +56,7 @@ Public Class CodeLibSearch
         Me.Cursor = Cursors.WaitCursor
         With Me.lvSearchItemSorter
             ' The comparer reads this index on every comparison, so it must be set before Sort.
-            .ColumnIndex = e.Column
+            .SortColumn = e.Column
         End With
         Me.lvSearch.Sort()
         Me.lvSearchPrevSortColumn = e.Column

@@ -26,13 +26,13 @@ Public Class CodeLibViewer
         InitializeComponent()
 
         'imagelist for tab icons
-        tbContent.ImageList = CodeLibSQLVS.fa
+        tbContent.ImageList = CodeLibSQLVS.imageList2
 
         'Ctrl+F opens the find window in the code editor
         AddHandler tacCode.ActiveTextAreaControl.TextArea.KeyDown, AddressOf connFindTextEditor
 
         '------------- Multi-column list sorting -------------
-        lvFileItemSorter = New ListViewItemComparer(0, SortOrder.None, ListViewItemComparer.ComparerMode.String)
+        lvFileItemSorter = New ListViewItemComparer(0, System.Windows.Forms.SortOrder.None, ListViewItemComparer.ComparerMode.String)
         'Set up the modes for the sorting of each column.
         With lvFileItemSorter
             ' One mode per lvFile column, in column order: Filename, Modified, Date Added, Size.
@@ -54,7 +54,7 @@ Public Class CodeLibViewer
         RaiseEvent lvDoubleClick(sender, e)
     End Sub
 
-    Private Sub miExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub miExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miExport.Click
         'export selected FILES
         With lvFile.SelectedItems
             If .Count <> 0 Then
@@ -101,7 +101,7 @@ Public Class CodeLibViewer
                         Try
                             ' Opens the file with its associated program. If that throws, for
                             ' example when no program is associated, Notepad is used instead.
-                            Process.Start(gVariables.fileLVI.SubItems(0).Text)
+                            System.Diagnostics.Process.Start(gVariables.fileLVI.SubItems(0).Text)
                         Catch exc As Exception
                             Dim prc As System.Diagnostics.Process = System.Diagnostics.Process.Start("notepad.exe", gVariables.fileLVI.SubItems(0).Text)
                         End Try
@@ -135,7 +135,7 @@ Public Class CodeLibViewer
                     strResults = .ExtractAttachments(CreateTempFolder("ZipTemp"), .lvFile)
                     For i As Integer = 0 To strResults.Count - 1
                         Try
-                            Process.Start(strResults(i).ToString)
+                            System.Diagnostics.Process.Start(strResults(i).ToString)
                         Catch exc As Exception
                             System.Diagnostics.Process.Start("notepad.exe", strResults(i).ToString)
                         End Try
@@ -151,7 +151,7 @@ Public Class CodeLibViewer
     ''' written by SaveFile. The returned list holds only the SaveFile results, including the empty
     ''' string SaveFile returns when it writes nothing.
     ''' </summary>
-    Private Function ExtractAttachments(ByVal rs As String, ByRef lvr As Windows.Forms.ListView, Optional ByVal vsStudio As String = "") As ArrayList
+    Private Function ExtractAttachments(ByVal rs As String, ByRef lvr As System.Windows.Forms.ListView, Optional ByVal vsStudio As String = "") As ArrayList
 
         Dim strNewfile As String
         Dim result As DialogResult
@@ -401,7 +401,7 @@ Public Class CodeLibViewer
 
     Private Sub connLV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvChildParent.KeyDown
 
-        If e.KeyCode = Windows.Forms.Keys.Enter Then
+        If e.KeyCode = System.Windows.Forms.Keys.Enter Then
             If CType(sender, ListView).Focused Then
 
                 ' Enter reuses the double-click path and passes Nothing as the event args, so
@@ -412,7 +412,7 @@ Public Class CodeLibViewer
         End If
     End Sub
 
-    Private Sub miSelectAllNotes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub miSelectAllNotes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miNotesCopy.Click
         rtbNotes.Copy()
     End Sub
     Private Sub miVBSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miNotesSelectAll.Click
@@ -420,7 +420,7 @@ Public Class CodeLibViewer
     End Sub
 
     '-----------------------------------------------------
-    Private Sub miCodeCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub miCodeCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miCodeCopy.Click
         Try
             Dim tc As ICSharpCode.TextEditor.TextAreaClipboardHandler
             tc = New ICSharpCode.TextEditor.TextAreaClipboardHandler(tacCode.ActiveTextAreaControl.TextArea)
@@ -467,7 +467,7 @@ Public Class CodeLibViewer
         Return td
     End Function
 
-    Private Sub miInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub miInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miInsert.Click
 
         ' Code that is empty or only whitespace is never inserted. The same check enables the menu
         ' item in cmCode_Popup.
@@ -493,7 +493,7 @@ Public Class CodeLibViewer
         End If
     End Sub
 
-    Private Sub cmCode_Popup(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmCode_Popup(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmCode.Popup
         With cmCode
             ' MenuItems(0) is miInsert. This depends on the item order set in cmCode.
             .MenuItems(0).Enabled = (tacCode.Text.Trim.Length > 0) AndAlso (gVariables.applicationObject.ActiveDocument IsNot Nothing)
@@ -502,12 +502,12 @@ Public Class CodeLibViewer
 
     '----------------------------------------------
 
-    Private Sub ListView1_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs)
+    Private Sub ListView1_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs) Handles lvFile.ColumnClick
 
         Cursor = Cursors.WaitCursor
         With Me.lvFileItemSorter
             ' Set the sort column to the new column.
-            .cc = e.Column
+            .SortColumn = e.Column
         End With
         ' Perform the sort with these new sort options.
         lvFile.Sort()
@@ -517,10 +517,10 @@ Public Class CodeLibViewer
 
     End Sub
 
-    Private Sub connFindRichTextBox(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub connFindRichTextBox(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles rtbNotes.KeyDown
 
         If e.Control Then
-            If e.KeyCode = Windows.Forms.Keys.F Then
+            If e.KeyCode = System.Windows.Forms.Keys.F Then
                 rtbNotes.Focus()
 
                 If Not frmFind Is Nothing Then
@@ -540,7 +540,7 @@ Public Class CodeLibViewer
     Private Sub connFindTextEditor(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
         If e.Control Then
-            If e.KeyCode = Windows.Forms.Keys.F Then
+            If e.KeyCode = System.Windows.Forms.Keys.F Then
                 tacCode.Focus()
 
                 If Not frmFind Is Nothing Then

@@ -24,9 +24,9 @@ Public Class frmConnMgr
         imageList2 = New ImageList
         imageList2.ColorDepth = ColorDepth.Depth32Bit
         imageList2.ImageSize = New Size(16, 16)
-        imageList2.Images.Add(CodeLibSQLVS.BitmapFromBase64("DBconnect"))
-        imageList2.Images.Add(CodeLibSQLVS.BitmapFromBase64("DBdisconnect"))
-        imageList2.Images.Add(CodeLibSQLVS.BitmapFromBase64(""))
+        imageList2.Images.Add(CodeLibSQLVS.LoadImage("DBconnect"))
+        imageList2.Images.Add(CodeLibSQLVS.LoadImage("DBdisconnect"))
+        imageList2.Images.Add(CodeLibSQLVS.LoadImage(""))
         imageList2.TransparentColor = Color.Transparent
         ListView1.SmallImageList = imageList2
         PopulateListview()
@@ -120,7 +120,7 @@ Public Class frmConnMgr
             Else
 
                 _connString &= "user id=" & objNodeList(0).Item("UserName").InnerText & ";"
-                _connString &= "password=" & DecryptString(objNodeList(0).Item("Password").InnerText, key) & ";"
+                _connString &= "password=" & ExecDecrypt(objNodeList(0).Item("Password").InnerText, GLBunion) & ";"
             End If
             ProfileName = objNodeList(0).Attributes("name").InnerText
             Me.DialogResult = DialogResult.OK

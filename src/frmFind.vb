@@ -70,7 +70,7 @@ Public Class frmFind
         End If
     End Sub
 
-    Private Sub closeButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub closeButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnClose.Click
         Me.Close()
     End Sub
 
@@ -94,7 +94,7 @@ Public Class frmFind
         End If
     End Sub
 
-    Private Sub replaceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub replaceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReplace.Click
         If txtFind.Text = "" Then
             MessageBox.Show("You must type in the text you want to find.", "Find?", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
@@ -112,7 +112,7 @@ Public Class frmFind
         End If
     End Sub
 
-    Private Sub replaceAllButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub replaceAllButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnReplaceAll.Click
         If txtFind.Text = "" Then
             MessageBox.Show("You must type in the text you want to find.", "Find?", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
@@ -130,7 +130,7 @@ Public Class frmFind
         End If
     End Sub
 
-    Private Sub formActivated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub formActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, txtFind.TextChanged
         If Me.txtFind.Text = "" Then
             Me.btnFind.Enabled = False
             Me.btnReplace.Enabled = False
