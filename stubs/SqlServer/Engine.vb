@@ -167,7 +167,7 @@ Public Class Engine
 
     Shared ReadOnly Tokens As New Regex(
         "\bLIKE\s+N?'(?<like>(?:[^']|'')*)'|\bN(?<nlit>'(?:[^']|'')*')|'(?:[^']|'')*'|\[(?:[^\]]|\]\])*\]|--[^\r\n]*" &
-        "|\bCOLLATE\s+database_default\b|\bGETDATE\s*\(\s*\)|\bDATALENGTH\b" &
+        "|\bCOLLATE\s+database_default\b|\bGETDATE\s*\(\s*\)|\bDATALENGTH\b|\b0x(?<hex>[0-9A-F]*)" &
         "|\bint\s+IDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)(?<nn>\s+NOT\s+NULL)?\s+PRIMARY\s+KEY\b" &
         "|\b(?<text>n?(?:var)?char\s*\(\s*(?:\d+|max)\s*\)|n?text\b)", RegexOptions.IgnoreCase)
 
@@ -183,6 +183,7 @@ Public Class Engine
                         Function(x) If(x.Value = "\", "\\", If("%_\".Contains(x.Groups(1).Value), "\", "") & x.Groups(1).Value)) & "' ESCAPE '\'"
                 End If
                 If m.Groups("nlit").Success Then Return m.Groups("nlit").Value
+                If m.Groups("hex").Success Then Return "X'" & m.Groups("hex").Value & "'"
                 If m.Groups("text").Success Then Return If(create, v & " COLLATE NOCASE", v)
                 If u.StartsWith("INT") Then Return "integer" & m.Groups("nn").Value & " PRIMARY KEY AUTOINCREMENT"
                 If u.StartsWith("COLLATE") Then Return "COLLATE NOCASE"
