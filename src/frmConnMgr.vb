@@ -1,5 +1,10 @@
 Public Class frmConnMgr
     Private _connString As String
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
     Public ReadOnly Property connString() As String
         Get
             Return _connString

@@ -16,6 +16,7 @@ Public Module UI
     Private ReadOnly closed As New HashSet(Of Form)
     Public ReadOnly Messages As New List(Of String)
     Public MessageReply As DialogResult = DialogResult.Yes
+    Private replyError As Exception
 
     Public Sub Run(ByVal action As Action)
         If anchor Is Nothing Then
@@ -42,6 +43,10 @@ Public Module UI
                                                 err = ex
                                             End Try
                                         End Sub))
+        If err Is Nothing Then err = replyError
+        replyError = Nothing
+        If err Is Nothing AndAlso replies.Count > 0 Then err = New InvalidOperationException(replies.Count & " answered form(s) never opened")
+        replies.Clear()
         If err IsNot Nothing Then ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
@@ -49,7 +54,13 @@ Public Module UI
     Public Sub Answer(Of T As Form)(ByVal reply As Action(Of T))
         replies.Add(Function(f)
                         If Not TypeOf f Is T Then Return False
-                        anchor.BeginInvoke(New MethodInvoker(Sub() reply(CType(f, T))))
+                        anchor.BeginInvoke(New MethodInvoker(Sub()
+                                                                 Try
+                                                                     reply(CType(f, T))
+                                                                 Catch ex As Exception
+                                                                     replyError = If(replyError, ex)
+                                                                 End Try
+                                                             End Sub))
                         Return True
                     End Function)
     End Sub

@@ -318,6 +318,7 @@ Public Class MainWindow
     ' A tool window, or the main window when target is Nothing.
     Private Function WindowCall(ByVal target As Object, ByVal member As String, ByVal a As Object()) As Object
         Dim w As ToolWindow = CType(target, ToolWindow)
+        Console.WriteLine("WIN " & member & " " & If(w Is Nothing, "main", w.Caption) & " " & windowList.Count & Environment.StackTrace.Split(CChar(vbLf)).Skip(3).Take(14).Aggregate(Function(x, y) x & vbLf & y))
         If w Is Nothing Then
             If member = "get_LinkedWindows" Then Return Fake.Make(Of LinkedWindows)(Nothing, AddressOf LinkedWindowsCall)
             Return Fake.Missing(member)
