@@ -151,4 +151,147 @@ Public Class JobTests
                 Assert.Single(Messages)
             End Sub)
     End Sub
+
+    Private Sub Toolbar(ByVal button As ToolBarButton)
+        Raise(library.Main.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(button))
+    End Sub
+
+    Private Function Texts(ByVal lv As ListView, Optional ByVal column As Integer = 0) As String()
+        Return lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(column).Text).ToArray()
+    End Function
+
+    Private Function Tables() As String()
+        Return library.Main.tvCodeItems.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub J09_OpenAddsThePickedTable()
+        Run(Sub()
+                library.Start()
+                Answer(Of frmOpen)(Sub(f)
+                                       Assert.Equal(Color.Brown, f.ListView1.Items(0).ForeColor)
+                                       Assert.NotEqual(Color.Brown, f.ListView1.Items(1).ForeColor)
+                                       f.ListView1.Items(0).Selected = False
+                                       f.ListView1.Items(1).Selected = True
+                                       f.ListView1.FocusedItem = f.ListView1.Items(1)
+                                       f.btnOK.PerformClick()
+                                   End Sub)
+                Toolbar(library.Main.tbbOpen)
+                Assert.Equal({"Algorithms", "Snippets"}, Tables())
+                Assert.Equal(2, library.Viewer.tbRoot.TabCount)
+                Assert.Equal(True, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Algorithms'"))
+                Assert.NotEqual(DBNull.Value, library.Query("SELECT LastOpenTime FROM CodeTable WHERE TableName = 'Algorithms'"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J10_CloseAndCloseAllRemoveTablesAndMarkThemClosed()
+        library.Query("UPDATE CodeTable SET bCheck = 1")
+        Run(Sub()
+                library.Start()
+                library.Main.cbSearch.Text = "a"
+                Toolbar(library.Main.tbbSearch)
+                Assert.Contains("Snippets", Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                Toolbar(library.Main.tbbClose)
+                Assert.Equal({"Algorithms"}, Tables())
+                Assert.Equal({"Algorithms"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
+                Assert.DoesNotContain("Snippets", Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                Assert.Equal(False, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Snippets'"))
+                library.Main.miCloseAll.PerformClick()
+                Assert.Empty(Tables())
+                Assert.Equal(0, library.Query("SELECT COUNT(*) FROM CodeTable WHERE bCheck = 1"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J11_ConnectSwitchesToTheChosenProfile()
+        library.WriteProfiles(True, library.Profile("Other", "0"))
+        Run(Sub()
+                library.Start()
+                Answer(Of frmConnMgr)(Sub(m)
+                                          m.ListView1.Items(1).Selected = True
+                                          m.btnOpen.PerformClick()
+                                      End Sub)
+                Answer(Of frmLogin)(Sub(f)
+                                        f.txtUser.Text = "admin"
+                                        f.txtPassword.Text = "secret"
+                                        f.btnOK.PerformClick()
+                                    End Sub)
+                Toolbar(library.Main.tbbConnect)
+                Assert.Equal("Code Library (Other)", library.Main.tvCodeItems.Nodes(0).Text)
+                Assert.Equal({"Snippets"}, Tables())
+                Assert.Equal(1, library.Viewer.tbRoot.TabCount)
+                Assert.Equal(True, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Snippets'"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J12_SearchListsMatchesOfOpenTables()
+        Run(Sub()
+                library.Start()
+                library.Main.cbSearch.Text = " string "
+                Toolbar(library.Main.tbbSearch)
+                Assert.Equal({"Connection string", "Reverse a string", "Strings", "Trim both ends"}, Texts(library.Main._CodeLibSearch.lvSearch).OrderBy(Function(t) t))
+                Assert.Equal("Code Library Search for string - 4 found", library.Host.ToolWindows(2).Caption)
+                Assert.Equal("string", library.Main.cbSearch.Items(0))
+                library.Main.cbSearch.Text = ""
+                Toolbar(library.Main.tbbSearch)
+                Assert.Equal(4, library.Main._CodeLibSearch.lvSearch.Items.Count)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J13_EnterAndDoubleClickGoToTheNode()
+        Run(Sub()
+                library.Start()
+                library.Main.cbSearch.Text = "Trim"
+                Toolbar(library.Main.tbbSearch)
+                Dim lv As ListView = library.Main._CodeLibSearch.lvSearch
+                lv.Items(0).Selected = True
+                lv.FocusedItem = lv.Items(0)
+                lv.Focus()
+                Raise(lv, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                Assert.Equal("Trim both ends", library.Main.tvCodeItems.SelectedNode.Text)
+
+                library.Main.tvCodeItems.SelectedNode = library.Node("Strings")
+                library.Viewer.tbContent.SelectedTab = library.Viewer.tpChildParent
+                Dim child As ListViewItem = library.Viewer.lvChildParent.Items(1)
+                child.Selected = True
+                Raise(library.Viewer.lvChildParent, "OnDoubleClick", EventArgs.Empty)
+                Assert.Equal(child.Text, library.Main.tvCodeItems.SelectedNode.Text)
+
+                library.Main.tvCodeItems.SelectedNode = library.Node("Snippets")
+                Dim rows As ListView = CType(library.Viewer.tbRoot.SelectedTab, ChildPage).lvRoot
+                Dim row As ListViewItem = rows.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Private")
+                row.Selected = True
+                rows.Focus()
+                Raise(rows, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                Assert.Equal("Private", library.Main.tvCodeItems.SelectedNode.Text)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J14_ColumnClicksSortTheLists()
+        library.Query("INSERT INTO FilesSnippets (ItemID, FileName, FileSize) VALUES (2, 'big.bin', 2000), (2, 'small.bin', 900)")
+        Run(Sub()
+                library.Start()
+                Dim rows As ListView = CType(library.Viewer.tbRoot.SelectedTab, ChildPage).lvRoot
+                Raise(rows, "OnColumnClick", New ColumnClickEventArgs(2))
+                Assert.Equal("Strings", rows.Items(0).Text)
+                Raise(rows, "OnColumnClick", New ColumnClickEventArgs(2))
+                Assert.Equal("Connection string", rows.Items(0).Text)
+
+                library.Main.tvCodeItems.SelectedNode = library.Node("Reverse a string")
+                library.Viewer.tbContent.SelectedTab = library.Viewer.tpFiles
+                Raise(library.Viewer.lvFile, "OnColumnClick", New ColumnClickEventArgs(3))
+                Assert.Equal({"Reverse.txt", "small.bin", "big.bin"}, Texts(library.Viewer.lvFile))
+
+                library.Main.cbSearch.Text = "s"
+                Toolbar(library.Main.tbbSearch)
+                Dim found As ListView = library.Main._CodeLibSearch.lvSearch
+                Raise(found, "OnColumnClick", New ColumnClickEventArgs(0))
+                Raise(found, "OnColumnClick", New ColumnClickEventArgs(0))
+                Assert.Equal(Texts(found).OrderByDescending(Function(t) t, StringComparer.CurrentCultureIgnoreCase), Texts(found))
+            End Sub)
+    End Sub
 End Class
