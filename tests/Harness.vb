@@ -50,10 +50,10 @@ Public Module UI
         If err IsNot Nothing Then ExceptionDispatchInfo.Capture(err).Throw()
     End Sub
 
-    ''' <summary>Answers the next shown form of type T; a reply may open further modal forms.</summary>
-    Public Sub Answer(Of T As Form)(ByVal reply As Action(Of T))
+    ''' <summary>Answers the next shown form of type T (and class name); a reply may open further modal forms.</summary>
+    Public Sub Answer(Of T As Form)(ByVal reply As Action(Of T), Optional ByVal name As String = Nothing)
         replies.Add(Function(f)
-                        If Not TypeOf f Is T Then Return False
+                        If Not TypeOf f Is T OrElse (name IsNot Nothing AndAlso f.GetType().Name <> name) Then Return False
                         anchor.BeginInvoke(New MethodInvoker(Sub()
                                                                  Try
                                                                      reply(CType(f, T))
@@ -106,6 +106,7 @@ Public Class Library
 
     Public Shared ReadOnly Root As String = FindRoot(AppDomain.CurrentDomain.BaseDirectory)
     Public Shared ReadOnly AddInPath As String = GetType(Connect).Assembly.Location
+    Public Shared ReadOnly OpenLog As String = Path.Combine(Path.GetTempPath(), "opened.log")
     Public ReadOnly Port As Integer
     Public Host As VisualStudio.MainWindow
     Private ReadOnly server As Process
@@ -124,8 +125,17 @@ Public Class Library
             line = server.StandardOutput.ReadLine()
         Loop Until line Is Nothing OrElse line.StartsWith("listening")
         WriteProfiles(True)
+        File.Delete(OpenLog)
         Messages.Clear()
         DeleteSettings()
+    End Sub
+
+    ' The program that opens a file with no desktop opener here: a notepad.exe on PATH that logs it.
+    Shared Sub New()
+        Dim dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "opener")).FullName
+        File.WriteAllText(Path.Combine(dir, "notepad.exe"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & OpenLog & """" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(dir, "notepad.exe") & """").WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
     Private Shared Function FindRoot(ByVal dir As String) As String

@@ -294,4 +294,126 @@ Public Class JobTests
                 Assert.Equal(Texts(found).OrderByDescending(Function(t) t, StringComparer.CurrentCultureIgnoreCase), Texts(found))
             End Sub)
     End Sub
+
+    Private Sub ShowItem(ByVal text As String, ByVal tab As TabPage)
+        library.Main.tvCodeItems.SelectedNode = library.Node(text)
+        library.Viewer.tbContent.SelectedTab = tab
+    End Sub
+
+    <Fact>
+    Public Sub J15_FilesAreViewedAndExportedWhole()
+        Dim big(2499999) As Byte
+        Call New Random(7).NextBytes(big)
+        library.Query("INSERT INTO FilesSnippets (ItemID, FileName, FileSize, [File]) VALUES (2, 'big.bin', @p0, @p1)", big.Length, big)
+        Dim target As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        File.WriteAllText(Path.Combine(target, "Reverse.txt"), "old")
+        SaveSetting(AppName, "Settings", "LastExtractPath", target)
+        Run(Sub()
+                library.Start()
+                ShowItem("Reverse a string", library.Viewer.tpFiles)
+                Dim lv As ListView = library.Viewer.lvFile
+                lv.Items(0).Selected = True
+                lv.FocusedItem = lv.Items(0)
+                lv.Focus()
+                library.Viewer.miView.PerformClick()
+                Dim viewed As String = Path.Combine(Path.GetTempPath(), "ZipTemp", "Reverse.txt")
+                Assert.Equal("Reverse me !", File.ReadAllText(viewed))
+                Threading.Thread.Sleep(500)
+                Assert.Equal(viewed, File.ReadAllText(Library.OpenLog).Trim())
+
+                lv.Items(1).Selected = True
+                Answer(Of Form)(Sub(f) f.DialogResult = DialogResult.OK, "DialogForm")
+                library.Viewer.miExport.PerformClick()
+                Assert.Equal(big, File.ReadAllBytes(Path.Combine(target, "big.bin")))
+                Assert.Equal("Reverse me !", File.ReadAllText(Path.Combine(target, "Reverse.txt")))
+                Assert.Equal({"Reverse.txt already exists." & vbCrLf & " Do you want to replace it?"}, Messages)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J16_CopyAndSelectAllInNotesAndCode()
+        Run(Sub()
+                library.Start()
+                ShowItem("Reverse a string", library.Viewer.tpNotes)
+                library.Viewer.miNotesSelectAll.PerformClick()
+                Assert.Equal(library.Viewer.rtbNotes.Text, library.Viewer.rtbNotes.SelectedText)
+                library.Viewer.miNotesCopy.PerformClick()
+                Assert.Equal("Reverses the characters of a string.", Clipboard.GetText())
+                library.Viewer.tbContent.SelectedTab = library.Viewer.tpCode
+                library.Viewer.miCodeSelectAll.PerformClick()
+                Assert.Equal(library.Viewer.tacCode.Text, library.Viewer.tacCode.ActiveTextAreaControl.SelectionManager.SelectedText)
+                library.Viewer.miCodeCopy.PerformClick()
+                Assert.Equal(library.Viewer.tacCode.Text, Clipboard.GetText())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J17_InsertInProjectPutsTheCodeAtTheCaret()
+        Run(Sub()
+                library.Start()
+                ShowItem("Strings", library.Viewer.tpCode)
+                Raise(library.Viewer.cmCode, "OnPopup", EventArgs.Empty)
+                Assert.False(library.Viewer.miInsert.Enabled)
+                ShowItem("Trim both ends", library.Viewer.tpCode)
+                Raise(library.Viewer.cmCode, "OnPopup", EventArgs.Empty)
+                Assert.True(library.Viewer.miInsert.Enabled)
+                Dim before As String = library.Host.DocumentText
+                library.Host.Caret = before.IndexOf("End Sub")
+                library.Viewer.miInsert.PerformClick()
+                Assert.Equal(before.Insert(before.IndexOf("End Sub"), "Dim trimmed As String = text.Trim()"), library.Host.DocumentText)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J18_FindWalksTheMatchesInTheCode()
+        Run(Sub()
+                library.Start()
+                ShowItem("Reverse a string", library.Viewer.tpCode)
+                Dim editor As ICSharpCode.TextEditor.TextEditorControl = library.Viewer.tacCode
+                Raise(editor.ActiveTextAreaControl.TextArea, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.F))
+                Dim find As frmFind = Application.OpenForms.OfType(Of frmFind).Single()
+                Assert.False(find.btnFind.Enabled)
+                find.txtFind.Text = "chars"
+                find.btnFind.PerformClick()
+                Dim first As Integer = editor.ActiveTextAreaControl.Caret.Offset
+                Assert.Equal("chars", editor.ActiveTextAreaControl.SelectionManager.SelectedText)
+                CallPrivate(find, "ProcessCmdKey", Message.Create(IntPtr.Zero, &H100, IntPtr.Zero, IntPtr.Zero), Keys.F3)
+                Assert.True(editor.ActiveTextAreaControl.Caret.Offset > first)
+                find.btnFind.PerformClick()
+                find.btnFind.PerformClick()
+                Assert.Equal(first, editor.ActiveTextAreaControl.Caret.Offset)
+                find.txtFind.Text = "nowhere"
+                find.btnFind.PerformClick()
+                Assert.Equal({"The specified text was not found."}, Messages)
+                find.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J19_UnloadSavesStateLogsOutAndRemovesTheCommand()
+        SaveSetting(AppName, "Settings", "SaveState", "True")
+        Run(Sub()
+                library.Start()
+                library.Main.tvCodeItems.SelectedNode = library.Node("Trim both ends")
+                library.Host.Shutdown()
+                Assert.Empty(library.Host.ToolWindows)
+                Assert.Empty(library.Host.CommandNames)
+                Assert.Null(_CodeLibSQLVS)
+            End Sub)
+        Assert.Equal("3", GetSetting(AppName, "Settings", "StateID_SQL"))
+        Assert.Equal("Snippets", GetSetting(AppName, "Settings", "StateDB_SQL"))
+        Assert.Equal(False, library.Query("SELECT Logged FROM CodeUsers WHERE Username = 'admin'"))
+        Assert.NotEqual(DBNull.Value, library.Query("SELECT Accessed FROM CodeUsers WHERE Username = 'admin'"))
+    End Sub
+
+    <Fact>
+    Public Sub J20_DecompressInflatesBase64ZlibText()
+        Dim text As String = String.Concat(Enumerable.Repeat("Public Sub Main() ' code library" & vbCrLf, 5000))
+        Dim packed As New MemoryStream
+        Using z As New ICSharpCode.SharpZipLib.Zip.Compression.Streams.DeflaterOutputStream(packed)
+            Dim data As Byte() = System.Text.Encoding.ASCII.GetBytes(text)
+            z.Write(data, 0, data.Length)
+        End Using
+        Assert.Equal(text, Global.CodeLibSQLVS.CodeLibSQLVS.Decompress(Convert.ToBase64String(packed.ToArray())))
+    End Sub
 End Class

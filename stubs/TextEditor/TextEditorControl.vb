@@ -31,7 +31,10 @@ Namespace ICSharpCode.TextEditor
                 Return If(area Is Nothing, "", area.Text)
             End Get
             Set(ByVal value As String)
-                If area IsNot Nothing Then area.Text = value
+                If area Is Nothing Then Return
+                area.Text = value
+                ' The caret starts at the top, so a later focus does not select the whole text.
+                area.Select(0, 0)
             End Set
         End Property
         ''' <summary>Applies the font and tab width of TextEditorProperties to the text box.</summary>

@@ -44,6 +44,7 @@ Public Class MainWindow
             document = New TextBox With {.Multiline = True, .ScrollBars = ScrollBars.Both, .WordWrap = False,
                                          .Dock = DockStyle.Fill, .Text = IO.File.ReadAllText(documentPath)}
             Text = IO.Path.GetFileName(documentPath) & " - Visual Studio"
+            document.Select(0, 0) ' the caret starts at the top, nothing selected
             Controls.Add(document)
         End If
         Dim status As New StatusStrip
@@ -318,7 +319,6 @@ Public Class MainWindow
     ' A tool window, or the main window when target is Nothing.
     Private Function WindowCall(ByVal target As Object, ByVal member As String, ByVal a As Object()) As Object
         Dim w As ToolWindow = CType(target, ToolWindow)
-        Console.WriteLine("WIN " & member & " " & If(w Is Nothing, "main", w.Caption) & " " & windowList.Count & Environment.StackTrace.Split(CChar(vbLf)).Skip(3).Take(14).Aggregate(Function(x, y) x & vbLf & y))
         If w Is Nothing Then
             If member = "get_LinkedWindows" Then Return Fake.Make(Of LinkedWindows)(Nothing, AddressOf LinkedWindowsCall)
             Return Fake.Missing(member)
@@ -330,7 +330,9 @@ Public Class MainWindow
             Case "set_Caption" : w.Form.Text = CStr(a(0))
             Case "get_AutoHides" : Return False
             Case "Close"
+                ' The window goes; the control it hosted lives on until its add-in disposes it.
                 windowList.Remove(w)
+                w.Form.Controls.Remove(w.Host)
                 w.Form.Dispose()
             Case Else : Return Fake.Missing(member)
         End Select
