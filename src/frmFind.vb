@@ -187,6 +187,7 @@ Public Class frmFind
         ' RichTextBox.Find selects the match, so assigning SelectedText replaces exactly that
         ' match.
         If lPos <> -1 Then
+            txt.Select(lPos, strFind.Length)
             If strType = "Replace" Then
                 txt.SelectedText = txtReplace.Text
             End If
@@ -349,6 +350,7 @@ Public Class frmFind
             ' through the text again.
             If lPos >= lLastPos Then
                 lLastPos = lPos
+                txt.Select(lPos, strFind.Length)
                 txt.SelectedText = strReplace
             Else
                 lLastPos = -1

@@ -84,6 +84,13 @@ Public Module UI
         Next
     End Sub
 
+    ''' <summary>Disposes every form a test left open.</summary>
+    Public Sub CloseAll()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot anchor).ToArray()
+            f.Dispose()
+        Next
+    End Sub
+
     ''' <summary>Raises a control's protected On... event method, as a user's action would.</summary>
     Public Sub Raise(ByVal target As Object, ByVal method As String, ByVal args As Object)
         target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {args.GetType()}, Nothing).Invoke(target, New Object() {args})
@@ -110,6 +117,7 @@ Public Class Library
     Public ReadOnly Port As Integer
     Public Host As VisualStudio.MainWindow
     Private ReadOnly server As Process
+    Private ReadOnly db As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db")
 
     Public Sub New()
         Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
@@ -118,7 +126,7 @@ Public Class Library
         listener.Stop()
         Dim table As String = """" & Path.Combine(Root, "src", "CodeLibTable.sql") & """"
         server = Process.Start(New ProcessStartInfo("mono", String.Format("SqlServer.exe {0} ""{1}"" sa sa-pw TableName=Snippets {2} TableName=Algorithms {2} ""{3}""",
-            Port, Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db"), table, Path.Combine(Root, "example", "Example.sql"))) With {
+            Port, db, table, Path.Combine(Root, "example", "Example.sql"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
         Dim line As String
         Do
@@ -201,6 +209,23 @@ Public Class Library
         End Using
     End Function
 
+    Public Sub Toolbar(ByVal button As ToolBarButton)
+        Raise(Main.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(button))
+    End Sub
+
+    Public Shared Function Texts(ByVal lv As ListView, Optional ByVal column As Integer = 0) As String()
+        Return lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(column).Text).ToArray()
+    End Function
+
+    Public Function Tables() As String()
+        Return Main.tvCodeItems.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
+    End Function
+
+    Public Sub ShowItem(ByVal text As String, ByVal tab As TabPage)
+        Main.tvCodeItems.SelectedNode = Node(text)
+        Viewer.tbContent.SelectedTab = tab
+    End Sub
+
     ''' <summary>The tree node with this text, anywhere under the root.</summary>
     Public Function Node(ByVal text As String) As TreeNode
         Return Find(Main.tvCodeItems.Nodes, text)
@@ -219,10 +244,13 @@ Public Class Library
         Try
             Run(Sub()
                     If Host IsNot Nothing AndAlso Not Host.IsDisposed Then Host.Shutdown()
+                    CloseAll()
                 End Sub)
         Finally
             DeleteSettings()
             server.Kill()
+            server.WaitForExit()
+            File.Delete(db)
         End Try
     End Sub
 End Class

@@ -152,18 +152,6 @@ Public Class JobTests
             End Sub)
     End Sub
 
-    Private Sub Toolbar(ByVal button As ToolBarButton)
-        Raise(library.Main.ToolBar1, "OnButtonClick", New ToolBarButtonClickEventArgs(button))
-    End Sub
-
-    Private Function Texts(ByVal lv As ListView, Optional ByVal column As Integer = 0) As String()
-        Return lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(column).Text).ToArray()
-    End Function
-
-    Private Function Tables() As String()
-        Return library.Main.tvCodeItems.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray()
-    End Function
-
     <Fact>
     Public Sub J09_OpenAddsThePickedTable()
         Run(Sub()
@@ -176,8 +164,8 @@ Public Class JobTests
                                        f.ListView1.FocusedItem = f.ListView1.Items(1)
                                        f.btnOK.PerformClick()
                                    End Sub)
-                Toolbar(library.Main.tbbOpen)
-                Assert.Equal({"Algorithms", "Snippets"}, Tables())
+                library.Toolbar(library.Main.tbbOpen)
+                Assert.Equal({"Algorithms", "Snippets"}, library.Tables())
                 Assert.Equal(2, library.Viewer.tbRoot.TabCount)
                 Assert.Equal(True, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Algorithms'"))
                 Assert.NotEqual(DBNull.Value, library.Query("SELECT LastOpenTime FROM CodeTable WHERE TableName = 'Algorithms'"))
@@ -190,15 +178,15 @@ Public Class JobTests
         Run(Sub()
                 library.Start()
                 library.Main.cbSearch.Text = "a"
-                Toolbar(library.Main.tbbSearch)
-                Assert.Contains("Snippets", Texts(library.Main._CodeLibSearch.lvSearch, 1))
-                Toolbar(library.Main.tbbClose)
-                Assert.Equal({"Algorithms"}, Tables())
+                library.Toolbar(library.Main.tbbSearch)
+                Assert.Contains("Snippets", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                library.Toolbar(library.Main.tbbClose)
+                Assert.Equal({"Algorithms"}, library.Tables())
                 Assert.Equal({"Algorithms"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
-                Assert.DoesNotContain("Snippets", Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                Assert.DoesNotContain("Snippets", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
                 Assert.Equal(False, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Snippets'"))
                 library.Main.miCloseAll.PerformClick()
-                Assert.Empty(Tables())
+                Assert.Empty(library.Tables())
                 Assert.Equal(0, library.Query("SELECT COUNT(*) FROM CodeTable WHERE bCheck = 1"))
             End Sub)
     End Sub
@@ -217,9 +205,9 @@ Public Class JobTests
                                         f.txtPassword.Text = "secret"
                                         f.btnOK.PerformClick()
                                     End Sub)
-                Toolbar(library.Main.tbbConnect)
+                library.Toolbar(library.Main.tbbConnect)
                 Assert.Equal("Code Library (Other)", library.Main.tvCodeItems.Nodes(0).Text)
-                Assert.Equal({"Snippets"}, Tables())
+                Assert.Equal({"Snippets"}, library.Tables())
                 Assert.Equal(1, library.Viewer.tbRoot.TabCount)
                 Assert.Equal(True, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Snippets'"))
             End Sub)
@@ -230,12 +218,12 @@ Public Class JobTests
         Run(Sub()
                 library.Start()
                 library.Main.cbSearch.Text = " string "
-                Toolbar(library.Main.tbbSearch)
-                Assert.Equal({"Connection string", "Reverse a string", "Strings", "Trim both ends"}, Texts(library.Main._CodeLibSearch.lvSearch).OrderBy(Function(t) t))
+                library.Toolbar(library.Main.tbbSearch)
+                Assert.Equal({"Connection string", "Reverse a string", "Strings", "Trim both ends"}, Library.Texts(library.Main._CodeLibSearch.lvSearch).OrderBy(Function(t) t))
                 Assert.Equal("Code Library Search for string - 4 found", library.Host.ToolWindows(2).Caption)
                 Assert.Equal("string", library.Main.cbSearch.Items(0))
                 library.Main.cbSearch.Text = ""
-                Toolbar(library.Main.tbbSearch)
+                library.Toolbar(library.Main.tbbSearch)
                 Assert.Equal(4, library.Main._CodeLibSearch.lvSearch.Items.Count)
             End Sub)
     End Sub
@@ -245,7 +233,7 @@ Public Class JobTests
         Run(Sub()
                 library.Start()
                 library.Main.cbSearch.Text = "Trim"
-                Toolbar(library.Main.tbbSearch)
+                library.Toolbar(library.Main.tbbSearch)
                 Dim lv As ListView = library.Main._CodeLibSearch.lvSearch
                 lv.Items(0).Selected = True
                 lv.FocusedItem = lv.Items(0)
@@ -284,20 +272,15 @@ Public Class JobTests
                 library.Main.tvCodeItems.SelectedNode = library.Node("Reverse a string")
                 library.Viewer.tbContent.SelectedTab = library.Viewer.tpFiles
                 Raise(library.Viewer.lvFile, "OnColumnClick", New ColumnClickEventArgs(3))
-                Assert.Equal({"Reverse.txt", "small.bin", "big.bin"}, Texts(library.Viewer.lvFile))
+                Assert.Equal({"Reverse.txt", "small.bin", "big.bin"}, Library.Texts(library.Viewer.lvFile))
 
                 library.Main.cbSearch.Text = "s"
-                Toolbar(library.Main.tbbSearch)
+                library.Toolbar(library.Main.tbbSearch)
                 Dim found As ListView = library.Main._CodeLibSearch.lvSearch
                 Raise(found, "OnColumnClick", New ColumnClickEventArgs(0))
                 Raise(found, "OnColumnClick", New ColumnClickEventArgs(0))
-                Assert.Equal(Texts(found).OrderByDescending(Function(t) t, StringComparer.CurrentCultureIgnoreCase), Texts(found))
+                Assert.Equal(Library.Texts(found).OrderByDescending(Function(t) t, StringComparer.CurrentCultureIgnoreCase), Library.Texts(found))
             End Sub)
-    End Sub
-
-    Private Sub ShowItem(ByVal text As String, ByVal tab As TabPage)
-        library.Main.tvCodeItems.SelectedNode = library.Node(text)
-        library.Viewer.tbContent.SelectedTab = tab
     End Sub
 
     <Fact>
@@ -310,7 +293,7 @@ Public Class JobTests
         SaveSetting(AppName, "Settings", "LastExtractPath", target)
         Run(Sub()
                 library.Start()
-                ShowItem("Reverse a string", library.Viewer.tpFiles)
+                library.ShowItem("Reverse a string", library.Viewer.tpFiles)
                 Dim lv As ListView = library.Viewer.lvFile
                 lv.Items(0).Selected = True
                 lv.FocusedItem = lv.Items(0)
@@ -334,7 +317,7 @@ Public Class JobTests
     Public Sub J16_CopyAndSelectAllInNotesAndCode()
         Run(Sub()
                 library.Start()
-                ShowItem("Reverse a string", library.Viewer.tpNotes)
+                library.ShowItem("Reverse a string", library.Viewer.tpNotes)
                 library.Viewer.miNotesSelectAll.PerformClick()
                 Assert.Equal(library.Viewer.rtbNotes.Text, library.Viewer.rtbNotes.SelectedText)
                 library.Viewer.miNotesCopy.PerformClick()
@@ -351,10 +334,10 @@ Public Class JobTests
     Public Sub J17_InsertInProjectPutsTheCodeAtTheCaret()
         Run(Sub()
                 library.Start()
-                ShowItem("Strings", library.Viewer.tpCode)
+                library.ShowItem("Strings", library.Viewer.tpCode)
                 Raise(library.Viewer.cmCode, "OnPopup", EventArgs.Empty)
                 Assert.False(library.Viewer.miInsert.Enabled)
-                ShowItem("Trim both ends", library.Viewer.tpCode)
+                library.ShowItem("Trim both ends", library.Viewer.tpCode)
                 Raise(library.Viewer.cmCode, "OnPopup", EventArgs.Empty)
                 Assert.True(library.Viewer.miInsert.Enabled)
                 Dim before As String = library.Host.DocumentText
@@ -368,7 +351,7 @@ Public Class JobTests
     Public Sub J18_FindWalksTheMatchesInTheCode()
         Run(Sub()
                 library.Start()
-                ShowItem("Reverse a string", library.Viewer.tpCode)
+                library.ShowItem("Reverse a string", library.Viewer.tpCode)
                 Dim editor As ICSharpCode.TextEditor.TextEditorControl = library.Viewer.tacCode
                 Raise(editor.ActiveTextAreaControl.TextArea, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.F))
                 Dim find As frmFind = Application.OpenForms.OfType(Of frmFind).Single()
