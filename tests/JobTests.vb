@@ -179,12 +179,13 @@ Public Class JobTests
                 library.Start()
                 library.Main.cbSearch.Text = "a"
                 library.Toolbar(library.Main.tbbSearch)
-                Assert.Contains("Snippets", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                Assert.Contains("Algorithms", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                library.Viewer.tbRoot.SelectedTab = library.Viewer.tbRoot.TabPages.Cast(Of TabPage).First(Function(p) p.Text = "Algorithms")
                 library.Toolbar(library.Main.tbbClose)
-                Assert.Equal({"Algorithms"}, library.Tables())
-                Assert.Equal({"Algorithms"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
-                Assert.DoesNotContain("Snippets", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
-                Assert.Equal(False, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Snippets'"))
+                Assert.Equal({"Snippets"}, library.Tables())
+                Assert.Equal({"Snippets"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
+                Assert.DoesNotContain("Algorithms", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
+                Assert.Equal(False, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Algorithms'"))
                 library.Main.miCloseAll.PerformClick()
                 Assert.Empty(library.Tables())
                 Assert.Equal(0, library.Query("SELECT COUNT(*) FROM CodeTable WHERE bCheck = 1"))
@@ -368,7 +369,8 @@ Public Class JobTests
                 find.txtFind.Text = "nowhere"
                 find.btnFind.PerformClick()
                 Assert.Equal({"The specified text was not found."}, Messages)
-                find.Close()
+                Raise(library.Viewer.rtbNotes, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.F))
+                Assert.Equal("Notes", Application.OpenForms.OfType(Of frmFind).Single().Mode)
             End Sub)
     End Sub
 
