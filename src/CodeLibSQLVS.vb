@@ -100,6 +100,7 @@ Partial Public Class CodeLibSQLVS
             Dim frmConnMgr As New frmConnMgr
 
             If frmConnMgr.ShowDialog = DialogResult.Cancel Then
+                frmConnMgr.Dispose()
                 ViewerWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 SearchWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 ContentsWindow.Close(vsSaveChanges.vsSaveChangesNo)
@@ -466,9 +467,12 @@ Partial Public Class CodeLibSQLVS
         SqlComm.Dispose()
 
         Dim frmLogin As New frmLogin
+        Dim loginResult As DialogResult = frmLogin.ShowDialog
+        ' Disposed here: under Mono a dialog left to the finalizer can crash the host.
+        frmLogin.Dispose()
 
         ' Cancelling the login closes the viewer and search windows; the connection is left open.
-        If frmLogin.ShowDialog = DialogResult.Cancel Then
+        If loginResult = DialogResult.Cancel Then
             Try
                 ViewerWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 SearchWindow.Close(vsSaveChanges.vsSaveChangesNo)

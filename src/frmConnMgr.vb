@@ -16,6 +16,7 @@ Public Class frmConnMgr
         If objFrm.ShowDialog() = DialogResult.OK Then
             PopulateListview(objFrm.strProfile)
         End If
+        objFrm.Dispose()
     End Sub
     Private Sub btnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdit.Click
         Dim sItem As ListViewItem = ListView1.SelectedItems(0)
@@ -23,6 +24,7 @@ Public Class frmConnMgr
         If objFrm.ShowDialog() = DialogResult.OK Then
             PopulateListview(objFrm.strProfile)
         End If
+        objFrm.Dispose()
     End Sub
     Friend WithEvents imageList2 As System.Windows.Forms.ImageList
     Private Sub frmConnMgr_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
