@@ -38,6 +38,7 @@ Public Class JobTests
                 Assert.IsType(Of Global.CodeLibSQLVS.CodeLibSQLVS)(library.Host.ToolWindows(0).HostedControl)
                 Assert.IsType(Of CodeLibViewer)(library.Host.ToolWindows(1).HostedControl)
                 Assert.IsType(Of CodeLibSearch)(library.Host.ToolWindows(2).HostedControl)
+                Assert.True(library.Host.ToolWindows.All(Function(w) w.Docked))
                 library.Host.ToolWindows(0).Form.Hide()
                 Assert.True(library.Host.PressButton("CodeLibSQLVS"))
                 Assert.Equal(3, library.Host.ToolWindows.Length)

@@ -122,12 +122,6 @@ Public Class MainWindow
         End Set
     End Property
 
-    Public ReadOnly Property StatusText As String
-        Get
-            Return statusLabel.Text
-        End Get
-    End Property
-
     ''' <summary>Closes the main window: OnBeginShutdown, then OnDisconnection(ext_dm_HostShutdown).</summary>
     Public Sub Shutdown()
         Disconnect()
