@@ -2,7 +2,6 @@
 ' working on a plain text box. This file: the control, its text area, caret, selection and options.
 Imports System
 Imports System.Drawing
-Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports ICSharpCode.TextEditor.Document
 
@@ -11,9 +10,7 @@ Namespace ICSharpCode.TextEditor
     ''' <summary>The editor: one multi-line text box filling a user control.</summary>
     Public Class TextEditorControl
         Inherits UserControl
-        Private Const WM_SETREDRAW As Integer = &HB
         Private ReadOnly area As New TextArea()
-        Private updateLevel As Integer
 
         Public Sub New()
             area.Dock = DockStyle.Fill
@@ -37,23 +34,17 @@ Namespace ICSharpCode.TextEditor
                 area.Select(0, 0)
             End Set
         End Property
-        ''' <summary>Applies the font and tab width of TextEditorProperties to the text box.</summary>
+        ''' <summary>Applies the font of TextEditorProperties to the text box; Mono's text box has no tab stops, so TabIndent is only kept.</summary>
         Public Sub OptionsChanged()
             If TextEditorProperties.Font IsNot Nothing Then area.Font = TextEditorProperties.Font
-            area.SetTabIndent(TextEditorProperties.TabIndent)
         End Sub
-        ''' <summary>Stops the text box redrawing until the matching EndUpdate.</summary>
+        ''' <summary>Holds the text box's layout until the matching EndUpdate.</summary>
         Public Sub BeginUpdate()
-            updateLevel += 1
-            If updateLevel = 1 Then area.Send(WM_SETREDRAW, IntPtr.Zero, IntPtr.Zero)
+            area.SuspendLayout()
         End Sub
         Public Sub EndUpdate()
-            If updateLevel = 0 Then Return
-            updateLevel -= 1
-            If updateLevel = 0 Then
-                area.Send(WM_SETREDRAW, New IntPtr(1), IntPtr.Zero)
-                area.Refresh()
-            End If
+            area.ResumeLayout()
+            area.Refresh()
         End Sub
         Public Shadows Function Focus() As Boolean
             Return area.Focus()
@@ -85,8 +76,6 @@ Namespace ICSharpCode.TextEditor
     ''' <summary>The text box itself, so its KeyDown, AllowDrop and focus are the editor's.</summary>
     Public Class TextArea
         Inherits TextBox
-        Private Const EM_SETTABSTOPS As Integer = &HCB
-        Private tabChars As Integer = 4
         Friend Sub New()
             Multiline = True
             AcceptsReturn = True
@@ -99,28 +88,6 @@ Namespace ICSharpCode.TextEditor
             SelectionManager = New SelectionManager(Me)
         End Sub
         Public ReadOnly Property SelectionManager As SelectionManager
-        ''' <summary>Sends a window message to the text box's own window procedure.</summary>
-        Friend Sub Send(ByVal msg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr)
-            If Not IsHandleCreated Then Return
-            Dim m As Message = Message.Create(Handle, msg, wParam, lParam)
-            WndProc(m)
-        End Sub
-        ''' <summary>Tab stops every so many characters (EM_SETTABSTOPS counts 4 units a character).</summary>
-        Friend Sub SetTabIndent(ByVal chars As Integer)
-            tabChars = Math.Max(1, chars)
-            Dim p As IntPtr = Marshal.AllocHGlobal(4)
-            Try
-                Marshal.WriteInt32(p, tabChars * 4)
-                Send(EM_SETTABSTOPS, New IntPtr(1), p)
-            Finally
-                Marshal.FreeHGlobal(p)
-            End Try
-            Invalidate()
-        End Sub
-        Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
-            MyBase.OnHandleCreated(e)
-            SetTabIndent(tabChars)
-        End Sub
         ''' <summary>Replaces length characters at offset, read-only or not, and leaves the caret after the new text.</summary>
         Friend Sub Edit(ByVal offset As Integer, ByVal length As Integer, ByVal text As String)
             Dim wasReadOnly As Boolean = [ReadOnly]
