@@ -13,5 +13,7 @@ mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe "$PORT" "$DB" sa sa-pw "${scr
 server=$!
 trap 'kill $server' EXIT
 until (echo > "/dev/tcp/127.0.0.1/$PORT") 2>/dev/null; do sleep 0.2; done
+# Notepad's stand-in, the viewer a stored file falls back to, comes first on PATH.
+export PATH="$PWD/stubs/Notepad:$PATH"
 run=(mono stubs/VisualStudio/bin/Debug/net48/VisualStudio.exe src/bin/Debug/net48/CodeLibSQLVS.dll example/Document.txt)
 if [ -z "${DISPLAY:-}" ]; then xvfb-run -a "${run[@]}"; else "${run[@]}"; fi

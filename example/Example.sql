@@ -16,7 +16,7 @@ End Function', N'3', NULL),
  (4, N'Connection string', 1, '2026-01-07 08:05:00', N'How to build one.', N'Dim cs As String = "data source=127.0.0.1,14330;"', NULL, NULL)
 GO
 INSERT INTO [FilesSnippets] ([ItemID], [FileName], [DateModified], [DateAdded], [FileSize], [File]) VALUES
- (2, N'Reverse.txt', '2026-01-05 09:10:00', '2026-01-05 09:10:00', 13, 0x52657665727365206D652021)
+ (2, N'Reverse.txt', '2026-01-05 09:10:00', '2026-01-05 09:10:00', 12, 0x52657665727365206D652021)
 GO
 INSERT INTO [ItemsAlgorithms] ([ParentID], [Description], [bChild], [DateAdded], [NotesText], [Code]) VALUES
  (0, N'Binary search', 1, '2026-02-01 10:00:00', N'Finds a value in a sorted array.', N'Dim i As Integer = Array.BinarySearch(sorted, value)')

@@ -239,9 +239,11 @@ Partial Public Class CodeLibSQLVS
 
     ''' <summary>
     ''' Opens one library table: its page in the viewer and collTabPages, and a tree node under the
-    ''' root holding its items nested by ParentID. bOpen marks it open in CodeTable.
+    ''' root holding its items nested by ParentID. bOpen marks it open in CodeTable. A table
+    ''' already open is left as it is.
     ''' </summary>
     Private Sub AddTab(ByVal tableName As String, ByVal bOpen As Boolean)
+        If collTabPages.Contains(tableName) Then Exit Sub
         Dim tPage As New ChildPage(Me)
         Dim tnTable, tn As TreeNode
         Dim items As New ArrayList
@@ -343,7 +345,8 @@ Partial Public Class CodeLibSQLVS
         Dim tPage As ChildPage
         Dim table, dependencies As String
 
-        If tn Is Nothing OrElse tn.Tag Is Nothing Then
+        ' Under Mono a node stays selected after its table's node is removed; it counts as none.
+        If tn Is Nothing OrElse tn.Tag Is Nothing OrElse tn.TreeView Is Nothing Then
             ShowTabCollection("tbRoot")
             Exit Sub
         End If

@@ -160,7 +160,7 @@ Public Class JobTests
                 Answer(Of frmOpen)(Sub(f)
                                        Assert.Equal(Color.Brown, f.ListView1.Items(0).ForeColor)
                                        Assert.NotEqual(Color.Brown, f.ListView1.Items(1).ForeColor)
-                                       f.ListView1.Items(0).Selected = False
+                                       ' Snippets, already open, stays selected: it is left as it is.
                                        f.ListView1.Items(1).Selected = True
                                        f.ListView1.FocusedItem = f.ListView1.Items(1)
                                        f.btnOK.PerformClick()
@@ -187,6 +187,8 @@ Public Class JobTests
                 Assert.Equal({"Snippets"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
                 Assert.DoesNotContain("Algorithms", Library.Texts(library.Main._CodeLibSearch.lvSearch, 1))
                 Assert.Equal(False, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Algorithms'"))
+                ' With an item of the last table selected.
+                library.Main.tvCodeItems.SelectedNode = library.Node("Trim both ends")
                 library.Main.miCloseAll.PerformClick()
                 Assert.Empty(library.Tables())
                 Assert.Equal(0, library.Query("SELECT COUNT(*) FROM CodeTable WHERE bCheck = 1"))

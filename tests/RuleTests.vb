@@ -151,7 +151,16 @@ Public Class RuleTests
                 library.Start(Nothing)
                 Answer(Of frmLogin)(Sub(f) f.btnCancel.PerformClick())
                 library.Host.PressButton("CodeLibSQLVS")
-                Assert.Equal({"Code Library"}, library.Host.ToolWindows.Select(Function(w) w.Caption))
+                Assert.Equal({"Code Library"}, library.Host.ToolWindows.Where(Function(w) w.Visible).Select(Function(w) w.Caption))
+                ' A closed viewer is shown again, with its control, when an opened table is selected.
+                Answer(Of frmOpen)(Sub(f)
+                                       f.ListView1.FocusedItem = f.ListView1.Items(0)
+                                       f.btnOK.PerformClick()
+                                   End Sub)
+                library.Toolbar(library.Main.tbbOpen)
+                library.Main.tvCodeItems.SelectedNode = library.Node("Snippets")
+                Assert.True(library.Host.ToolWindows(1).Visible)
+                Assert.Equal({"Snippets"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
             End Sub)
     End Sub
 
@@ -178,7 +187,10 @@ Public Class RuleTests
                                       End Sub)
                 library.Start(Nothing)
                 library.Host.PressButton("CodeLibSQLVS")
-                Assert.Empty(library.Host.ToolWindows)
+                Assert.DoesNotContain(library.Host.ToolWindows, Function(w) w.Visible)
+                ' The button shows the closed window again.
+                Assert.True(library.Host.PressButton("CodeLibSQLVS"))
+                Assert.True(library.Host.ToolWindows(0).Visible)
             End Sub)
         Dim xml As String = File.ReadAllText(xmlPath)
         Assert.Contains("name=""Renamed""", xml)

@@ -97,7 +97,7 @@ Public Class MainWindow
         End Get
     End Property
 
-    ''' <summary>Tool windows created and not yet closed by the add-in.</summary>
+    ''' <summary>Tool windows created, shown or closed (hidden), until shutdown disposes them.</summary>
     Public ReadOnly Property ToolWindows As ToolWindow()
         Get
             Return windowList.ToArray()
@@ -147,7 +147,9 @@ Public Class MainWindow
         Dim custom As Array = New Object() {}
         ext.OnBeginShutdown(custom)
         ext.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, custom)
+        ' Each window goes; the control it hosted lives on until its add-in disposes it.
         For Each w As ToolWindow In windowList
+            w.Form.Controls.Remove(w.Host)
             w.Form.Dispose()
         Next
         windowList.Clear()
@@ -324,10 +326,9 @@ Public Class MainWindow
             Case "set_Caption" : w.Form.Text = CStr(a(0))
             Case "get_AutoHides" : Return False
             Case "Close"
-                ' The window goes; the control it hosted lives on until its add-in disposes it.
-                windowList.Remove(w)
-                w.Form.Controls.Remove(w.Host)
-                w.Form.Dispose()
+                ' As in Visual Studio, the window only hides: the same Window object shows it
+                ' again with its control. Shutdown disposes it.
+                w.Form.Hide()
             Case Else : Return Fake.Missing(member)
         End Select
         Return Nothing
