@@ -6,10 +6,6 @@ Imports System.Windows.Forms
 Module Notepad
     <STAThread>
     Sub Main(ByVal args As String())
-        If args.Length < 1 Then
-            Console.Error.WriteLine("usage: notepad.exe FILE")
-            Return
-        End If
         Dim form As New Form With {.Text = IO.Path.GetFileName(args(0)), .Size = New Drawing.Size(600, 400)}
         form.Controls.Add(New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .WordWrap = False,
                                             .Dock = DockStyle.Fill, .Text = IO.File.ReadAllText(args(0))})
