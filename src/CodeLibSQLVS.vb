@@ -474,8 +474,10 @@ Partial Public Class CodeLibSQLVS
         ' Disposed here: under Mono a dialog left to the finalizer can crash the host.
         frmLogin.Dispose()
 
-        ' Cancelling the login closes the viewer and search windows; the connection is left open.
+        ' Cancelling the login closes the viewer and search windows and the connection, so the next
+        ' Open asks for the login again.
         If loginResult = DialogResult.Cancel Then
+            SqlConn.Close()
             Try
                 ViewerWindow.Close(vsSaveChanges.vsSaveChangesNo)
                 SearchWindow.Close(vsSaveChanges.vsSaveChangesNo)
@@ -510,6 +512,8 @@ Partial Public Class CodeLibSQLVS
                 SqlReader = SqlComm.ExecuteReader(CommandBehavior.Default)
             Catch ex As Exception
                 MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                SqlComm.Dispose()
+                Exit Sub
             End Try
 
             alTables = New ArrayList
@@ -862,7 +866,10 @@ Partial Public Class CodeLibSQLVS
         Dim tmp As ListView.SelectedListViewItemCollection
 
         tmp = CType(sender, ListView).SelectedItems
-        Me.tvCodeItems.SelectedNode = CType(curTabPage.curNodeKeys(CStr(tmp(0).Tag)), TreeNode)
+        If tmp.Count = 0 Then Exit Sub
+        ' The listed child nodes belong to the selected node's table, which an Open since may have
+        ' left other than the current page.
+        Me.tvCodeItems.SelectedNode = CType(CType(collTabPages(Split(Me.tvCodeItems.SelectedNode.FullPath, "\")(1)), ChildPage).curNodeKeys(CStr(tmp(0).Tag)), TreeNode)
     End Sub
 
     Private Sub tbVerify_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick

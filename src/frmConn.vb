@@ -15,7 +15,7 @@ Public Class frmConn
 
     Public Sub New(ByVal profileName As String)
         Me.New()
-        _item = CType(objDOC.SelectSingleNode("/CodeLib/ConnectionProfileList/item[@name='" & profileName & "']"), XmlElement)
+        _item = CType(objDOC.SelectSingleNode("/CodeLib/ConnectionProfileList/item[@name=" & XPathString(profileName) & "]"), XmlElement)
         If _item Is Nothing Then Exit Sub
 
         txtName.Text = profileName

@@ -102,7 +102,7 @@ Public Class frmConnMgr
         Dim result As DialogResult = MessageBox.Show(prompt, "Confirm Profile Delete", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
         If result = DialogResult.Yes Then
 
-            objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item[@name='" & ListView1.SelectedItems(0).SubItems(0).Text & "']")
+            objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item[@name=" & XPathString(ListView1.SelectedItems(0).SubItems(0).Text) & "]")
             Dim ctr As Integer
             For ctr = 0 To objNodeList.Count - 1
 
@@ -117,7 +117,7 @@ Public Class frmConnMgr
 
     Private Sub btnOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpen.Click
 
-        objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item[@name='" & Me.ListView1.SelectedItems(0).SubItems(0).Text & "']")
+        objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item[@name=" & XPathString(Me.ListView1.SelectedItems(0).SubItems(0).Text) & "]")
 
         If objNodeList.Count > 0 Then
             _connString = "initial catalog=CodeLib;Connect Timeout=20;"

@@ -204,6 +204,12 @@ Public Class frmFind
 
         If strFind Is Nothing Then Exit Sub
 
+        ' Replace starts at the selection, as in the notes, so the match a Find selected is the one
+        ' replaced; the caret is the selection's end.
+        If strType = "Replace" Then
+            txt.ActiveTextAreaControl.Caret.Position = txt.Document.OffsetToPosition(txt.ActiveTextAreaControl.Caret.Offset - txt.ActiveTextAreaControl.SelectionManager.SelectedText.Length)
+        End If
+
         Do
             If bMatchCase Then
                 ' The search starts at the caret, and each hit moves the caret to the end of its
@@ -360,10 +366,12 @@ Public Class frmFind
 
     'Replace string using TextEditorControl
     Private Sub ReplaceIn(ByRef txt As ICSharpCode.TextEditor.TextEditorControl, ByVal strFind As String, ByVal strReplace As String, ByVal bMatchCase As Boolean, ByVal bMatchWholeWord As Boolean)
-        ' Replaces every case-sensitive occurrence, including ones inside longer words, and
-        ' reloads the whole text. strFind must not be empty; the Replace All handler checks
-        ' txtFind first.
-        txt.Text = txt.Text.Replace(strFind, strReplace)
+        ' Replaces every occurrence, honouring Match case and, with Whole word, the word characters
+        ' Find uses, and reloads the whole text. strFind must not be empty; the Replace All handler
+        ' checks txtFind first.
+        Dim pattern As String = Regex.Escape(strFind)
+        If bMatchWholeWord Then pattern = "(?<![A-Za-z0-9])" & pattern & "(?![A-Za-z0-9])"
+        txt.Text = Regex.Replace(txt.Text, pattern, Function(m As Match) strReplace, If(bMatchCase, RegexOptions.None, RegexOptions.IgnoreCase))
     End Sub
 
     'F3 finds the next match

@@ -26,8 +26,8 @@ Public Class frmOpen
 
 
     Private Sub ButtonOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        ' The focused row only gates the check; the names returned come from every selected row.
-        Dim Selected As ListViewItem = ListView1.FocusedItem
+        ' The names returned come from every selected row, so the first of them gates the check.
+        Dim Selected As ListViewItem = If(ListView1.SelectedItems.Count > 0, ListView1.SelectedItems(0), Nothing)
         If Selected Is Nothing Then
             MessageBox.Show(Me, "Nothing Selected!")
         Else

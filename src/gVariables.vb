@@ -59,6 +59,12 @@ Public Module gVariables
         End Using
     End Function
 
+    ' A profile name as an XPath string literal; concat() carries any apostrophe, so a name such as
+    ' Bob's still selects its item.
+    Public Function XPathString(ByVal text As String) As String
+        Return "concat('" & text.Replace("'", "', ""'"", '") & "', '')"
+    End Function
+
     Private Function CreateCipher(ByVal key As String) As TripleDES
         Dim hash As Byte() = New MD5CryptoServiceProvider().ComputeHash(Encoding.UTF8.GetBytes(key))
         Dim tdes As TripleDES = TripleDES.Create()

@@ -59,6 +59,8 @@ Public Module UI
                                                                      reply(CType(f, T))
                                                                  Catch ex As Exception
                                                                      replyError = If(replyError, ex)
+                                                                     ' A failed reply ends its form, so the test fails instead of waiting.
+                                                                     f.Close()
                                                                  End Try
                                                              End Sub))
                         Return True

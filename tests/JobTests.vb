@@ -52,23 +52,23 @@ Public Class JobTests
         Run(Sub()
                 Answer(Of frmConnMgr)(Sub(m)
                                           Answer(Of frmConn)(Sub(c)
-                                                                 c.txtName.Text = "Local"
+                                                                 c.txtName.Text = "Bob's"
                                                                  c.txtServer.Text = "127.0.0.1," & library.Port
                                                                  c.txtUser.Text = "sa"
                                                                  c.txtPassword.Text = "sa-pw"
                                                                  c.btnOK.PerformClick()
                                                              End Sub)
                                           m.btnNew.PerformClick()
-                                          Assert.Equal("Local", m.ListView1.SelectedItems(0).Text)
+                                          Assert.Equal("Bob's", m.ListView1.SelectedItems(0).Text)
                                           m.btnDefault.PerformClick()
                                           m.btnOpen.PerformClick()
                                       End Sub)
                 library.Start()
                 Dim xml As String = File.ReadAllText(xmlPath)
-                Assert.Contains("<item selected=""1"" name=""Local"">", xml)
+                Assert.Contains("<item selected=""1"" name=""Bob's"">", xml)
                 Assert.DoesNotContain("sa-pw", xml)
                 Assert.Equal(ConnectionState.Open, SqlConn.State)
-                Assert.Equal("Local", ProfileName)
+                Assert.Equal("Bob's", ProfileName)
             End Sub)
     End Sub
 
@@ -100,6 +100,15 @@ Public Class JobTests
                 Assert.Equal({"Snippets"}, library.Main.tvCodeItems.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
                 Assert.Equal({"Snippets"}, library.Viewer.tbRoot.TabPages.Cast(Of TabPage).Select(Function(p) p.Text))
                 Assert.Equal(0, library.Query("SELECT COUNT(*) FROM CodeTable WHERE TableName = ' '"))
+                ' A table list that fails to load is shown, and nothing is read from it.
+                library.Query("DROP TABLE CodeLink")
+                Answer(Of frmLogin)(Sub(f)
+                                        f.txtUser.Text = "admin"
+                                        f.txtPassword.Text = "secret"
+                                        f.btnOK.PerformClick()
+                                    End Sub)
+                CallPrivate(library.Main, "RefreshDB")
+                Assert.Single(Messages)
             End Sub)
     End Sub
 
@@ -160,12 +169,18 @@ Public Class JobTests
                 Answer(Of frmOpen)(Sub(f)
                                        Assert.Equal(Color.Brown, f.ListView1.Items(0).ForeColor)
                                        Assert.NotEqual(Color.Brown, f.ListView1.Items(1).ForeColor)
-                                       ' Snippets, already open, stays selected: it is left as it is.
+                                       ' With every row deselected, OK says so and the dialog stays.
+                                       f.ListView1.FocusedItem = f.ListView1.Items(0)
+                                       f.ListView1.Items(0).Selected = False
+                                       f.btnOK.PerformClick()
+                                       Assert.True(f.Visible)
+                                       ' Snippets, already open, is selected too: it is left as it is.
+                                       f.ListView1.Items(0).Selected = True
                                        f.ListView1.Items(1).Selected = True
-                                       f.ListView1.FocusedItem = f.ListView1.Items(1)
                                        f.btnOK.PerformClick()
                                    End Sub)
                 library.Toolbar(library.Main.tbbOpen)
+                Assert.Equal({"Nothing Selected!"}, Messages)
                 Assert.Equal({"Algorithms", "Snippets"}, library.Tables())
                 Assert.Equal(2, library.Viewer.tbRoot.TabCount)
                 Assert.Equal(True, library.Query("SELECT bCheck FROM CodeTable WHERE TableName = 'Algorithms'"))
@@ -251,6 +266,21 @@ Public Class JobTests
                 child.Selected = True
                 Raise(library.Viewer.lvChildParent, "OnDoubleClick", EventArgs.Empty)
                 Assert.Equal(child.Text, library.Main.tvCodeItems.SelectedNode.Text)
+                library.Main.tvCodeItems.SelectedNode = library.Node("Strings")
+                library.Viewer.tbContent.SelectedTab = library.Viewer.tpChildParent
+                library.Viewer.lvChildParent.Focus()
+                Raise(library.Viewer.lvChildParent, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                Assert.Equal("Strings", library.Main.tvCodeItems.SelectedNode.Text)
+                ' Open makes Algorithms the current page; the child is still found in Snippets.
+                Answer(Of frmOpen)(Sub(f)
+                                       f.ListView1.Items(1).Selected = True
+                                       f.btnOK.PerformClick()
+                                   End Sub)
+                library.Toolbar(library.Main.tbbOpen)
+                child = library.Viewer.lvChildParent.Items(0)
+                child.Selected = True
+                Raise(library.Viewer.lvChildParent, "OnDoubleClick", EventArgs.Empty)
+                Assert.Same(library.Node(child.Text), library.Main.tvCodeItems.SelectedNode)
 
                 library.Main.tvCodeItems.SelectedNode = library.Node("Snippets")
                 Dim rows As ListView = CType(library.Viewer.tbRoot.SelectedTab, ChildPage).lvRoot

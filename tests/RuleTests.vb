@@ -124,6 +124,27 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ReplaceInCodeTakesTheSelectedMatchAndHonoursTheOptions()
+        Run(Sub()
+                Dim editor As New ICSharpCode.TextEditor.TextEditorControl With {.Text = "one two one"}
+                Dim find As New frmFind(editor) With {.Mode = "Code", .bReadOnly = False}
+                find.Show()
+                find.txtFind.Text = "one"
+                find.txtReplace.Text = "1"
+                find.btnFind.PerformClick()
+                find.btnReplace.PerformClick()
+                Assert.Equal("1 two one", editor.Text)
+                editor.Text = "Cat cat catalog"
+                find.txtFind.Text = "cat"
+                find.txtReplace.Text = "dog"
+                find.chkMatchWord.Checked = True
+                find.btnReplaceAll.PerformClick()
+                Assert.Equal("dog dog catalog", editor.Text)
+                find.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SavedNodeIsSelectedAgainAtStart()
         SaveSetting(AppName, "Settings", "SaveState", "True")
         SaveSetting(AppName, "Settings", "StateID_SQL", "3")
@@ -152,11 +173,15 @@ Public Class RuleTests
                 Answer(Of frmLogin)(Sub(f) f.btnCancel.PerformClick())
                 library.Host.PressButton("CodeLibSQLVS")
                 Assert.Equal({"Code Library"}, library.Host.ToolWindows.Where(Function(w) w.Visible).Select(Function(w) w.Caption))
-                ' A closed viewer is shown again, with its control, when an opened table is selected.
-                Answer(Of frmOpen)(Sub(f)
-                                       f.ListView1.FocusedItem = f.ListView1.Items(0)
-                                       f.btnOK.PerformClick()
-                                   End Sub)
+                Assert.Equal(ConnectionState.Closed, SqlConn.State)
+                ' Open asks for the login first. A closed viewer is shown again, with its control,
+                ' when an opened table is selected.
+                Answer(Of frmLogin)(Sub(f)
+                                        f.txtUser.Text = "admin"
+                                        f.txtPassword.Text = "secret"
+                                        f.btnOK.PerformClick()
+                                    End Sub)
+                Answer(Of frmOpen)(Sub(f) f.btnOK.PerformClick())
                 library.Toolbar(library.Main.tbbOpen)
                 library.Main.tvCodeItems.SelectedNode = library.Node("Snippets")
                 Assert.True(library.Host.ToolWindows(1).Visible)
@@ -166,7 +191,7 @@ Public Class RuleTests
 
     <Fact>
     Public Sub ProfilesAreEditedDeletedOnlyWhenConfirmedAndCancelCloses()
-        library.WriteProfiles(False, library.Profile("Old", "0"), library.Profile("Spare", "0"))
+        library.WriteProfiles(False, library.Profile("Bob&apos;s", "0"), library.Profile("Spare&apos;s", "0"))
         Run(Sub()
                 Answer(Of frmConnMgr)(Sub(m)
                                           Answer(Of frmConn)(Sub(c)
