@@ -21,7 +21,8 @@ Partial Class ChildPage
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
     Private Sub InitializeComponent()
-        Me.ToolTip1 = New System.Windows.Forms.ToolTip
+        Me.components = New System.ComponentModel.Container
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.lvRoot = New System.Windows.Forms.ListView
         Me.SuspendLayout()
         '

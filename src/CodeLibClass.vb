@@ -68,9 +68,9 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
                         grf.Clear(System.Drawing.SystemColors.Control)
                         ' The resource name is resolved against this type's namespace, so it must
                         ' stay embedded next to this class.
-                        grf.DrawImage( _
-                                New System.Drawing.Bitmap(Me.GetType(), "CodeLibSQL.bmp"), _
-                                        0, 0)
+                        Using res As New System.Drawing.Bitmap(Me.GetType(), "CodeLibSQL.bmp")
+                            grf.DrawImage(res, 0, 0)
+                        End Using
                         ' The drawing surface is released before the bitmap is converted.
                         grf.Dispose()
 
@@ -211,7 +211,7 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
                                     regProcess.StartInfo.FileName = "regsvr32"
                                     ' /s runs regsvr32 silently. WaitForExit makes sure
                                     ' registration has finished before the retry.
-                                    regProcess.StartInfo.Arguments = "/s VSUserControlHost.dll"
+                                    regProcess.StartInfo.Arguments = "/s """ & IO.Path.Combine(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location), "VSUserControlHost.dll") & """"
                                     regProcess.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
                                     regProcess.Start()
                                     regProcess.WaitForExit()
@@ -247,6 +247,10 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
                                 End If
                             Catch e As Exception
                                 MessageBox.Show(e.ToString)
+                                ' The half-made window is closed and forgotten, so the next Exec
+                                ' builds it again.
+                                If Not gVariables.ContentsWindow Is Nothing Then gVariables.ContentsWindow.Close(vsSaveChanges.vsSaveChangesNo)
+                                gVariables.ContentsWindow = Nothing
                                 handled = False
                                 Exit Sub
                             End Try

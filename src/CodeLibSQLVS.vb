@@ -1012,7 +1012,7 @@ Partial Public Class CodeLibSQLVS
             i += 1
 
             sqlStr = "SELECT DISTINCT a.ID, a.Description, a.bChild, a.DateAdded FROM "
-            sqlStr = sqlStr & "[Items" & tableName & "] a"
+            sqlStr = sqlStr & "[Items" & tableName.Replace("]", "]]") & "] a"
             ' Only rows with bDelete = 0 are searched, across Description, NotesText and Code.
             sqlStr = sqlStr & " WHERE a.bDelete = 0 AND (a.Description LIKE '%" & EscapeLike(strSearch) & "%'"
             sqlStr = sqlStr & " OR a.NotesText LIKE '%" & EscapeLike(strSearch) & "%'"

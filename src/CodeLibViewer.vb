@@ -111,7 +111,7 @@ Public Class CodeLibViewer
 
                         If result = DialogResult.Yes Then
                             sql(0) = "DELETE FROM [Files"
-                            sql(1) = gVariables.strMDB
+                            sql(1) = gVariables.strMDB.Replace("]", "]]")
                             sql(2) = "] WHERE ID="
                             ' CInt throws on a Tag that is not a whole number, before any SQL
                             ' runs.
@@ -134,6 +134,8 @@ Public Class CodeLibViewer
                     'extract the attachments from the database and open them
                     strResults = .ExtractAttachments(CreateTempFolder("ZipTemp"), .lvFile)
                     For i As Integer = 0 To strResults.Count - 1
+                        ' An empty result is a file SaveFile did not write: nothing to open.
+                        If strResults(i).ToString = "" Then Continue For
                         Try
                             System.Diagnostics.Process.Start(strResults(i).ToString)
                         Catch exc As Exception
@@ -157,7 +159,7 @@ Public Class CodeLibViewer
         Dim result As DialogResult
 
         If vsStudio = "" Then
-            vsStudio = "Files" + gVariables.strMDB
+            vsStudio = "Files" + gVariables.strMDB.Replace("]", "]]")
         End If
 
         Dim strTempFile As ArrayList = New ArrayList
@@ -308,38 +310,40 @@ Public Class CodeLibViewer
         ' Create the byte array that's used to write the data chunk to disk.  
         Dim buffer(ChunkSize - 1) As Byte
 
-        ' Write the data out to the file
-        Do
-            ' The pointer comes back as a VarBinary output and is passed in as the Binary(16)
-            ' parameter READTEXT expects.
-            prm_ReadPointer.Value = prm_Pointer.Value
+        ' Write the data out to the file; the file is closed even when a chunk fails.
+        Try
+            Do
+                ' The pointer comes back as a VarBinary output and is passed in as the Binary(16)
+                ' parameter READTEXT expects.
+                prm_ReadPointer.Value = prm_Pointer.Value
 
-            ' Get the data
-            If offset + ChunkSize < CInt(prm_Length.Value) Then
-                prm_Size.Value = ChunkSize
-            Else
-                prm_Size.Value = CInt(prm_Length.Value) - offset
-            End If
+                ' Get the data
+                If offset + ChunkSize < CInt(prm_Length.Value) Then
+                    prm_Size.Value = ChunkSize
+                Else
+                    prm_Size.Value = CInt(prm_Length.Value) - offset
+                End If
 
-            ' Each chunk gets its own reader, closed before the next ExecuteReader, because one
-            ' connection allows only one open reader at a time.
-            Dim reader As SqlDataReader = cmd_ReadData.ExecuteReader(CommandBehavior.SequentialAccess)
-            reader.Read()
+                ' Each chunk gets its own reader, closed before the next ExecuteReader, because one
+                ' connection allows only one open reader at a time.
+                Using reader As SqlDataReader = cmd_ReadData.ExecuteReader(CommandBehavior.SequentialAccess)
+                    reader.Read()
 
-            ' Write the chunk to disk
-            reader.GetBytes(fieldIndex, 0, buffer, 0, CInt(prm_Size.Value))
+                    ' Write the chunk to disk
+                    reader.GetBytes(fieldIndex, 0, buffer, 0, CInt(prm_Size.Value))
 
-            reader.Close()
-            ' Only Size bytes are written, so a short final chunk does not also write bytes left
-            ' in the buffer by the previous chunk.
-            fs.Write(buffer, 0, CInt(prm_Size.Value))
+                End Using
+                ' Only Size bytes are written, so a short final chunk does not also write bytes left
+                ' in the buffer by the previous chunk.
+                fs.Write(buffer, 0, CInt(prm_Size.Value))
 
-            offset = offset + CInt(prm_Size.Value)
+                offset = offset + CInt(prm_Size.Value)
 
-            prm_Offset.Value = offset
-        Loop While offset < CInt(prm_Length.Value)
-
-        fs.Close()
+                prm_Offset.Value = offset
+            Loop While offset < CInt(prm_Length.Value)
+        Finally
+            fs.Close()
+        End Try
         Return localfile
 
     End Function
@@ -356,7 +360,7 @@ Public Class CodeLibViewer
 
             Dim sql(4) As String
             sql(0) = "DELETE FROM [Files"
-            sql(1) = gVariables.strMDB
+            sql(1) = gVariables.strMDB.Replace("]", "]]")
             sql(2) = "] WHERE ID="
             sql(3) = CStr(CInt(.Item(ind).Tag))
             sql(4) = ""
