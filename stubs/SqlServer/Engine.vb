@@ -83,7 +83,7 @@ Public Class Engine
             If t.Success Then e = "CASE WHEN " & t.Groups(1).Value & " IS NULL THEN NULL ELSE rowid END"
             names.Add(m.Groups(1).Value) : exprs.Add(e) : isPtr.Add(t.Success)
         Next
-        Dim table = Regex.Match(from, "^\s*(\[[^\]]*\]|\w+)").Value.Trim()
+        Dim table = Regex.Match(from, "^\s*(\[(?:[^\]]|\]\])*\]|\w+)").Value.Trim()
         Dim n = 0
         Using cmd = Command(Translate("SELECT " & String.Join(", ", exprs) & " FROM " & from), prms), r = cmd.ExecuteReader()
             While r.Read()
@@ -110,7 +110,7 @@ Public Class Engine
             Throw New Exception("The text, ntext, or image pointer value conflicts with the column name specified.")
         End If
         Dim prms As New Dictionary(Of String, Object) From {{"@o", offset + 1}, {"@s", size}, {"@r", BitConverter.ToInt64(ptr, 0)}}
-        Using cmd = Command("SELECT substr(" & column & ", @o, @s) AS " & column & " FROM " & table & " WHERE rowid = @r", prms), r = cmd.ExecuteReader()
+        Using cmd = Command(Translate("SELECT substr(" & column & ", @o, @s) AS " & column & " FROM " & table & " WHERE rowid = @r"), prms), r = cmd.ExecuteReader()
             SendSet(r, w, done, TypeInfo.Bytes)
         End Using
     End Sub
