@@ -869,7 +869,8 @@ Partial Public Class CodeLibSQLVS
         If tmp.Count = 0 Then Exit Sub
         ' The listed child nodes belong to the selected node's table, which an Open since may have
         ' left other than the current page.
-        Me.tvCodeItems.SelectedNode = CType(CType(collTabPages(Split(Me.tvCodeItems.SelectedNode.FullPath, "\")(1)), ChildPage).curNodeKeys(CStr(tmp(0).Tag)), TreeNode)
+        Dim tPage As ChildPage = CType(collTabPages(Split(Me.tvCodeItems.SelectedNode.FullPath, "\")(1)), ChildPage)
+        Me.tvCodeItems.SelectedNode = CType(tPage.curNodeKeys(CStr(tmp(0).Tag)), TreeNode)
     End Sub
 
     Private Sub tbVerify_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
