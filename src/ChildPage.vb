@@ -19,7 +19,7 @@ Public Class ChildPage
 
     Private Sub lvRoot_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvRoot.Resize
         Dim snd_tag As String = CType(CType(sender, ListView).Tag, String)
-        Dim subtract As Integer
+        Dim nodeWidth As Integer
 
         Select Case snd_tag
             Case "lvRoot"
@@ -30,9 +30,9 @@ Public Class ChildPage
                         lvRootWidth = Me.lvRoot.Width
                         ' The Node column gets the list width minus 251, but never less than 330:
                         ' a width of 848 gives 597, and 500 gives 330.
-                        subtract = lvRootWidth - 251
-                        If subtract < 330 Then subtract = 330
-                        Me.lvRoot.Columns.Item(0).Width = subtract
+                        nodeWidth = lvRootWidth - 251
+                        If nodeWidth < 330 Then nodeWidth = 330
+                        Me.lvRoot.Columns.Item(0).Width = nodeWidth
                     End If
                 End If
             Case Else
@@ -48,7 +48,7 @@ Public Class ChildPage
         _frmMain.tvCodeItems.SelectedNode = CType(_curNodeKeys.Item(CType(CType(sender, ListView).SelectedItems(0).Tag, String)), TreeNode)
     End Sub
 
-    Private Sub ChildPage_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvRoot.KeyDown
+    Private Sub lvRoot_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvRoot.KeyDown
         If e.KeyCode = Keys.Enter Then
             If Me.lvRoot.Focused = True Then
                 lvRoot_ItemActivate(sender, Nothing)

@@ -551,8 +551,9 @@ Partial Public Class CodeLibSQLVS
                     Try
                         prevPage = curTabPage
                         prevMDB = strMDB
-                        ' The page is looked up by table name and the node by its ID key in dTree;
-                        ' if either lookup fails, the previous page and database are put back.
+                        ' The page is looked up by table name and the node by its ID key in
+                        ' curNodeKeys; if either lookup fails, the previous page and database are
+                        ' put back.
                         curTabPage = CType(collTabPages(strCurDB), ChildPage)
                         strMDB = curTabPage.Text
                         Me.tvCodeItems.SelectedNode = CType(curTabPage.curNodeKeys(strNodeID), TreeNode)
@@ -736,24 +737,24 @@ Partial Public Class CodeLibSQLVS
         End Select
     End Sub
 
-    Private Sub AddtoLV(ByVal tmpPage As ChildPage, ByVal nodeItem As TreeNode, ByVal pr As Boolean, ByVal tb As String)
+    Private Sub AddtoLV(ByVal tmpPage As ChildPage, ByVal nodeItem As TreeNode, ByVal bChild As Boolean, ByVal dateAdded As String)
         Dim tmp As ListViewItem = tmpPage.lvRoot.Items.Add(nodeItem.Text)
 
         With tmp
             .Tag = nodeItem.Tag
-            ' A true pr gives image 5. Otherwise the item is drawn in RoyalBlue with image 2.
-            If pr Then
+            ' A child item gets image 5. Otherwise the item is drawn in RoyalBlue with image 2.
+            If bChild Then
                 .ImageIndex = 5
             Else
                 .ForeColor = Color.RoyalBlue
                 .ImageIndex = 2
             End If
             .SubItems.Add(nodeItem.Parent.Text)
-            .SubItems.Add(tb)
+            .SubItems.Add(dateAdded)
         End With
     End Sub
 
-    Private Sub AddtoLV(ByVal tmpLV As ListView, ByVal ItemText As String, ByVal tb As String, ByVal DateAdded As String, ByVal tID As Integer, ByVal pr As Boolean)
+    Private Sub AddtoLV(ByVal tmpLV As ListView, ByVal ItemText As String, ByVal tableName As String, ByVal DateAdded As String, ByVal tID As Integer, ByVal bChild As Boolean)
         tmpLV.BeginUpdate()
 
         With tmpLV
@@ -761,13 +762,13 @@ Partial Public Class CodeLibSQLVS
 
             With tmp
                 .Tag = tID
-                If pr Then
+                If bChild Then
                     .ImageIndex = 5
                 Else
                     .ForeColor = Color.RoyalBlue
                     .ImageIndex = 2
                 End If
-                .SubItems.Add(tb)
+                .SubItems.Add(tableName)
                 .SubItems.Add(DateAdded)
             End With
         End With
@@ -782,13 +783,13 @@ Partial Public Class CodeLibSQLVS
         End With
     End Sub
 
-    Private Sub AddtoLV(ByVal nTitle As String, ByVal nId As Integer, ByVal dAdded As String, ByVal dExecute As String, ByVal lSize As Long)
+    Private Sub AddtoLV(ByVal nTitle As String, ByVal nId As Integer, ByVal dModified As String, ByVal dAdded As String, ByVal lSize As Long)
         With _CodeLibViewer.lvFile.Items
             fileLVI = .Add(nTitle)
 
             With fileLVI
+                .SubItems.Add(dModified)
                 .SubItems.Add(dAdded)
-                .SubItems.Add(dExecute)
                 ' A size of zero or less leaves the size column blank and uses image 17.
                 If lSize > 0 Then
                     .SubItems.Add(FormatNumber(lSize, 0).ToString)
@@ -816,23 +817,23 @@ Partial Public Class CodeLibSQLVS
     End Sub
 
     Private Sub AutoExpand(ByVal n As TreeNode)
-        Dim pr As Boolean
-        Dim tmpTxt As String
+        Dim bChild As Boolean
+        Dim dateAdded As String
 
         curTabPage.lvRoot.BeginUpdate()
 
         For i As Integer = 0 To curTabPage.lvRoot.Items.Count - 1
             ' The matching item is rebuilt from the node, keeping its table name and its image-5
-            ' flag; pr is False unless that image was set.
+            ' flag; bChild is False unless that image was set.
             If curTabPage.lvRoot.Items(i).Tag.ToString = n.Tag.ToString Then
-                tmpTxt = curTabPage.lvRoot.Items(i).SubItems(2).Text
+                dateAdded = curTabPage.lvRoot.Items(i).SubItems(2).Text
 
                 If curTabPage.lvRoot.Items(i).ImageIndex = 5 Then
-                    pr = True
+                    bChild = True
                 End If
                 curTabPage.lvRoot.Items(i).Remove()
 
-                AddtoLV(curTabPage, n, pr, tmpTxt)
+                AddtoLV(curTabPage, n, bChild, dateAdded)
 
                 Exit For
             End If
@@ -841,7 +842,7 @@ Partial Public Class CodeLibSQLVS
         curTabPage.lvRoot.EndUpdate()
     End Sub
 
-    Private Sub tvCodeItems_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
+    Private Sub _CodeLibSearch_lvDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
         Dim listViewFocused As Boolean = CType(sender, ListView).Focused
 
         If listViewFocused = True Then
@@ -849,7 +850,7 @@ Partial Public Class CodeLibSQLVS
 
             ' The sender is a ListView whose SubItems(1) holds the table name. The current page is
             ' switched when the item belongs to another table, then the item's ID Tag is looked up
-            ' in that page's dTree.
+            ' in that page's curNodeKeys.
             If tmpCurItem.SubItems(1).Text <> strMDB Then
                 curTabPage = CType(collTabPages(tmpCurItem.SubItems(1).Text), ChildPage)
                 strMDB = curTabPage.Text
@@ -862,7 +863,7 @@ Partial Public Class CodeLibSQLVS
         End If
     End Sub
 
-    Private Sub SearchLVSelect(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibViewer.lvDoubleClick
+    Private Sub _CodeLibViewer_lvDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibViewer.lvDoubleClick
         Dim tmp As ListView.SelectedListViewItemCollection
 
         tmp = CType(sender, ListView).SelectedItems
@@ -873,7 +874,7 @@ Partial Public Class CodeLibSQLVS
         Me.tvCodeItems.SelectedNode = CType(tPage.curNodeKeys(CStr(tmp(0).Tag)), TreeNode)
     End Sub
 
-    Private Sub tbVerify_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
+    Private Sub ToolBar1_ButtonClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
         ' Buttons are dispatched by the Tag strings set in the designer.
         Dim tpTag As String = CStr(e.Button.Tag)
 

@@ -35,7 +35,7 @@ Public Class CodeLibSearch
     End Sub
 
 #Region "lvSearch"
-    Private Sub CopyToDatabases_MenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnLvDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
         RaiseEvent lvDoubleClick(sender, e)
     End Sub
 
@@ -45,7 +45,7 @@ Public Class CodeLibSearch
             ' Requires focus and at least one selected item. Handlers get Nothing as EventArgs.
             If CType(sender, ListView).Focused Then
                 If CType(sender, ListView).SelectedItems.Count > 0 Then
-                    CopyToDatabases_MenuItem_Click(sender, Nothing)
+                    OnLvDoubleClick(sender, Nothing)
                 End If
             End If
         End If

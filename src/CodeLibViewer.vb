@@ -149,20 +149,20 @@ Public Class CodeLibViewer
     End Sub
 
     ''' <summary>
-    ''' Copies the selected files of lvr into folder rs. Disk files are copied; database files are
+    ''' Copies the selected files of lvr into the folder. Disk files are copied; database files are
     ''' written by SaveFile. The returned list holds only the SaveFile results, including the empty
     ''' string SaveFile returns when it writes nothing.
     ''' </summary>
-    Private Function ExtractAttachments(ByVal rs As String, ByRef lvr As System.Windows.Forms.ListView, Optional ByVal vsStudio As String = "") As ArrayList
+    Private Function ExtractAttachments(ByVal folder As String, ByRef lvr As System.Windows.Forms.ListView, Optional ByVal table As String = "") As ArrayList
 
         Dim strNewfile As String
         Dim result As DialogResult
 
-        If vsStudio = "" Then
-            vsStudio = "Files" + gVariables.strMDB.Replace("]", "]]")
+        If table = "" Then
+            table = "Files" + gVariables.strMDB.Replace("]", "]]")
         End If
 
-        Dim strTempFile As ArrayList = New ArrayList
+        Dim savedFiles As ArrayList = New ArrayList
         Dim intLast As Integer = lvr.SelectedItems.Count - 1
 
         'for each SELECTED FILE - copy over to extract folder
@@ -178,7 +178,7 @@ Public Class CodeLibViewer
                 'what happens if file is missing?
                 Dim source As New FileInfo(lvr.SelectedItems(i).Text)
                 If source.Exists Then
-                    strNewfile = rs + System.IO.Path.DirectorySeparatorChar + System.IO.Path.GetFileName(lvr.SelectedItems(i).Text)
+                    strNewfile = folder + System.IO.Path.DirectorySeparatorChar + System.IO.Path.GetFileName(lvr.SelectedItems(i).Text)
 
                     'does file exists already
                     Dim target As New FileInfo(strNewfile)
@@ -200,7 +200,7 @@ Public Class CodeLibViewer
                 End If
             Else
                 'OVERWRITE????--------------------------------------------------
-                Dim target As New FileInfo(rs + System.IO.Path.DirectorySeparatorChar + lvr.SelectedItems(i).Text)
+                Dim target As New FileInfo(folder + System.IO.Path.DirectorySeparatorChar + lvr.SelectedItems(i).Text)
                 If target.Exists Then
                     result = MessageBox.Show(lvr.SelectedItems(i).Text + " already exists." + vbCrLf + " Do you want to replace it?", "Question!", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                 End If
@@ -226,7 +226,7 @@ Public Class CodeLibViewer
                     End If
 
                     'save file from SQL Server TO selected folder
-                    strTempFile.Add(Me.SaveFile(rs + System.IO.Path.DirectorySeparatorChar + lvr.SelectedItems(i).Text, CInt(lvr.SelectedItems(i).Tag), vsStudio))
+                    savedFiles.Add(Me.SaveFile(folder + System.IO.Path.DirectorySeparatorChar + lvr.SelectedItems(i).Text, CInt(lvr.SelectedItems(i).Tag), table))
                 End If
 
                 'reset to regular cursor
@@ -235,7 +235,7 @@ Public Class CodeLibViewer
         Next i
 
         GC.Collect()
-        Return strTempFile
+        Return savedFiles
     End Function
 
 
@@ -403,7 +403,7 @@ Public Class CodeLibViewer
         Return strFullPath
     End Function
 
-    Private Sub connLV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvChildParent.KeyDown
+    Private Sub lvChildParent_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvChildParent.KeyDown
 
         If e.KeyCode = System.Windows.Forms.Keys.Enter Then
             If CType(sender, ListView).Focused Then
@@ -416,10 +416,10 @@ Public Class CodeLibViewer
         End If
     End Sub
 
-    Private Sub miSelectAllNotes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miNotesCopy.Click
+    Private Sub miNotesCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miNotesCopy.Click
         rtbNotes.Copy()
     End Sub
-    Private Sub miVBSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miNotesSelectAll.Click
+    Private Sub miNotesSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miNotesSelectAll.Click
         rtbNotes.SelectAll()
     End Sub
 
@@ -506,7 +506,7 @@ Public Class CodeLibViewer
 
     '----------------------------------------------
 
-    Private Sub ListView1_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs) Handles lvFile.ColumnClick
+    Private Sub lvFile_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs) Handles lvFile.ColumnClick
 
         Cursor = Cursors.WaitCursor
         With Me.lvFileItemSorter
