@@ -56,9 +56,7 @@ Partial Class ChildPage
 
         Me.lvRoot.ListViewItemSorter = Me.lvRootItemSorter
 
-        Dim s(0) As Control
-        s(0) = Me.lvRoot
-        Me.Controls.AddRange(s)
+        Me.Controls.Add(Me.lvRoot)
         '
         'ChildPage
         '

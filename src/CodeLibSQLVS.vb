@@ -139,8 +139,7 @@ Partial Public Class CodeLibSQLVS
     Public Shared Function LoadImage(ByVal s As String) As Bitmap
         ' ResourceManager.GetObject returns Nothing for a missing name, so callers may get
         ' Nothing.
-        Dim b As Bitmap = CType(rmToolBarItems.GetObject(s), Bitmap)
-        Return b
+        Return CType(rmToolBarItems.GetObject(s), Bitmap)
     End Function
 
     Friend Shared Sub SetEditorOptions(ByVal tmpEditor As ICSharpCode.TextEditor.TextEditorControl)
@@ -180,7 +179,7 @@ Partial Public Class CodeLibSQLVS
         ' Splitting on both ',' and '=' puts the font name at index 1 and the size at index 3.
         ' With the default setting, args(1) is "Courier New" and args(3) is "10", giving Courier
         ' New at 10. Any other layout of the string picks up different fields.
-        Return New Font(args(1), Math.Round(CInt(args(3))))
+        Return New Font(args(1), CInt(args(3)))
 
     End Function
 
@@ -421,13 +420,11 @@ Partial Public Class CodeLibSQLVS
         ' The buffer has 100001 bytes, since VB array bounds are inclusive. The input is Base64 of
         ' zlib-deflated bytes, and each chunk read is decoded as ASCII by itself.
         Dim buffer(100000) As Byte
-        Dim total As Integer = 0
         Dim size As Integer
 
         Do
             size = zis.Read(buffer, 0, buffer.Length)
             If size > 0 Then
-                total += size
                 sb.Append(Encoding.ASCII.GetString(buffer, 0, size))
             Else
                 Exit Do
@@ -458,7 +455,7 @@ Partial Public Class CodeLibSQLVS
             SqlConn = New SqlConnection(strProvider)
             SqlConn.Open()
         Catch ex As Exception
-            MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
 
@@ -511,7 +508,7 @@ Partial Public Class CodeLibSQLVS
                 ' result sets are enabled.
                 SqlReader = SqlComm.ExecuteReader(CommandBehavior.Default)
             Catch ex As Exception
-                MessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 SqlComm.Dispose()
                 Exit Sub
             End Try
@@ -539,8 +536,8 @@ Partial Public Class CodeLibSQLVS
             alTables = Nothing
 
             If CBool(GetSetting(AppName, "Settings", "SaveState", "False")) Then
-                strNodeID = GetSetting(AppName, "Settings", "StateID_SQL", "0").ToString
-                strCurDB = GetSetting(AppName, "Settings", "StateDB_SQL", "").ToString
+                strNodeID = GetSetting(AppName, "Settings", "StateID_SQL", "0")
+                strCurDB = GetSetting(AppName, "Settings", "StateDB_SQL", "")
 
                 ' StateID "0" with an empty StateDB is what dispose saves when no node was
                 ' selected, and it also matches the defaults, so the root is shown.
@@ -843,9 +840,7 @@ Partial Public Class CodeLibSQLVS
     End Sub
 
     Private Sub _CodeLibSearch_lvDoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _CodeLibSearch.lvDoubleClick
-        Dim listViewFocused As Boolean = CType(sender, ListView).Focused
-
-        If listViewFocused = True Then
+        If CType(sender, ListView).Focused Then
             Dim tmpCurItem As ListViewItem = CType(sender, ListView).FocusedItem
 
             ' The sender is a ListView whose SubItems(1) holds the table name. The current page is
@@ -858,7 +853,7 @@ Partial Public Class CodeLibSQLVS
             Try
                 Me.tvCodeItems.SelectedNode = CType(curTabPage.curNodeKeys(CStr(tmpCurItem.Tag)), TreeNode)
             Catch ex As Exception
-                MessageBox.Show(ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub
@@ -1030,7 +1025,6 @@ Partial Public Class CodeLibSQLVS
                 End While
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "[" & ex.Source & "] Error! :-(", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Finally
             End Try
 
             ' The reader is closed on each pass, whether or not it failed, before the next table's

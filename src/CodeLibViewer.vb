@@ -62,8 +62,7 @@ Public Class CodeLibViewer
                 ' Documents when none is stored.
                 FolderBrowserDialog1.SelectedPath = GetSetting(gVariables.AppName, "Settings", "LastExtractPath", System.Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments))
                 If FolderBrowserDialog1.ShowDialog = DialogResult.OK Then
-                    Dim strResults As ArrayList
-                    strResults = Me.ExtractAttachments(FolderBrowserDialog1.SelectedPath, lvFile)
+                    Me.ExtractAttachments(FolderBrowserDialog1.SelectedPath, lvFile)
                 End If
             End If
         End With
@@ -103,7 +102,7 @@ Public Class CodeLibViewer
                             ' example when no program is associated, Notepad is used instead.
                             System.Diagnostics.Process.Start(gVariables.fileLVI.SubItems(0).Text)
                         Catch exc As Exception
-                            Dim prc As System.Diagnostics.Process = System.Diagnostics.Process.Start("notepad.exe", gVariables.fileLVI.SubItems(0).Text)
+                            System.Diagnostics.Process.Start("notepad.exe", gVariables.fileLVI.SubItems(0).Text)
                         End Try
                     Else
                         'if it does not exist - msg box asking to remove from indexes/list
@@ -121,7 +120,7 @@ Public Class CodeLibViewer
                             gVariables.SqlComm = New SqlCommand(String.Concat(sql), gVariables.SqlConn)
 
                             'delete file in database
-                            Dim sqlresults As Integer = gVariables.SqlComm.ExecuteNonQuery()
+                            gVariables.SqlComm.ExecuteNonQuery()
                             gVariables.SqlComm.Dispose()
 
                             ' The item is removed only after the delete returns. If the delete
@@ -215,7 +214,7 @@ Public Class CodeLibViewer
                     Try
                         File.Copy(lvr.SelectedItems(i).Text, strNewfile, True)
                     Catch exc As Exception
-                        MessageBox.Show(exc.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        MessageBox.Show(exc.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End Try
                     '-----------------------------------------------
                 Else
@@ -270,7 +269,7 @@ Public Class CodeLibViewer
 
         ' Execute the Get Pointer Command (to fill the TextPointer
         ' and Length parameters)
-        Dim pointerResult As Integer = cmd_GetPointer.ExecuteNonQuery()
+        cmd_GetPointer.ExecuteNonQuery()
         cmd_GetPointer.Dispose()
 
         ' A NULL column yields no text pointer, so this returns before any local file is created.
@@ -299,7 +298,7 @@ Public Class CodeLibViewer
             ' the caller before this point.
             fs = New FileStream(localfile, FileMode.Create, FileAccess.Write)
         Catch e As Exception
-            MessageBox.Show(e.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(e.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             If Not fs Is Nothing Then fs.Close()
             Return ""
         End Try
@@ -369,7 +368,7 @@ Public Class CodeLibViewer
             gVariables.SqlComm = New SqlCommand(String.Concat(sql), gVariables.SqlConn)
 
             'delete file in database
-            Dim sqlresults As Integer = gVariables.SqlComm.ExecuteNonQuery()
+            gVariables.SqlComm.ExecuteNonQuery()
             gVariables.SqlComm.Dispose()
 
         End With
@@ -430,8 +429,7 @@ Public Class CodeLibViewer
             tc = New ICSharpCode.TextEditor.TextAreaClipboardHandler(tacCode.ActiveTextAreaControl.TextArea)
             tc.Copy(sender, e)
         Catch ex As ArgumentOutOfRangeException
-            Dim y As ArgumentOutOfRangeException = ex
-            MessageBox.Show(y.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
     Private Sub miCodeSelectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miCodeSelectAll.Click
@@ -440,8 +438,7 @@ Public Class CodeLibViewer
             tc = New ICSharpCode.TextEditor.TextAreaClipboardHandler(tacCode.ActiveTextAreaControl.TextArea)
             tc.SelectAll(sender, e)
         Catch ex As ArgumentOutOfRangeException
-            Dim y As ArgumentOutOfRangeException = ex
-            MessageBox.Show(y.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(ex.Message, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub
 
@@ -476,8 +473,7 @@ Public Class CodeLibViewer
         ' Code that is empty or only whitespace is never inserted. The same check enables the menu
         ' item in cmCode_Popup.
         Dim source_len As Integer = tacCode.Text.Trim.Length
-        Dim x As Integer = 0
-        If source_len > x AndAlso gVariables.applicationObject.ActiveDocument IsNot Nothing Then
+        If source_len > 0 AndAlso gVariables.applicationObject.ActiveDocument IsNot Nothing Then
             Dim target_doc As EnvDTE.TextDocument
             target_doc = GetTextDocument(gVariables.applicationObject.ActiveDocument.ProjectItem, False)
             If Not target_doc Is Nothing Then

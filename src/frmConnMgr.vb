@@ -54,7 +54,6 @@ Public Class frmConnMgr
     Private Sub PopulateListview(Optional ByVal Profile As String = "")
 
         ListView1.BeginUpdate()
-        Dim objNode As System.Xml.XmlNode = gVariables.objNode
         objNodeList = objNode.SelectNodes("/CodeLib/ConnectionProfileList/item")
         Dim Ctr1 As Integer
         ListView1.Items.Clear()

@@ -148,16 +148,14 @@ Public Class frmFind
 
         Dim lPos As Integer
         Dim fr As RichTextBoxFinds
-        Dim bMatchCased As Boolean = True
 
-        ' bMatchCased is always True, so this chain only maps the checkboxes: both give MatchCase
-        ' Or WholeWord, case only gives MatchCase, word only gives WholeWord, and neither gives
-        ' None.
-        If bMatchCased = (bMatchCase And bMatchWholeWord) Then
+        ' The checkboxes map to the find options: both give MatchCase Or WholeWord, case only gives
+        ' MatchCase, word only gives WholeWord, and neither gives None.
+        If bMatchCase And bMatchWholeWord Then
             fr = RichTextBoxFinds.MatchCase Or RichTextBoxFinds.WholeWord
-        ElseIf bMatchCased = bMatchCase Then
+        ElseIf bMatchCase Then
             fr = RichTextBoxFinds.MatchCase
-        ElseIf bMatchCased = bMatchWholeWord Then
+        ElseIf bMatchWholeWord Then
             fr = RichTextBoxFinds.WholeWord
         Else
             fr = RichTextBoxFinds.None
@@ -260,7 +258,7 @@ Public Class frmFind
                 End If
 
                 If index = -1 Then
-                    Dim result As DialogResult = MessageBox.Show("The specified text was not found.", "Find", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show("The specified text was not found.", "Find", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Else
                     txt.ActiveTextAreaControl.TextArea.SelectionManager.ClearSelection()
                     txt.ActiveTextAreaControl.TextArea.SelectionManager.SetSelection(New DefaultSelection(txt.Document, txt.Document.OffsetToPosition(iFirstPos), txt.Document.OffsetToPosition(iOffset)))
@@ -329,13 +327,12 @@ Public Class frmFind
 
         Dim fr As RichTextBoxFinds
         Dim lPos As Integer
-        Dim bMatchCased As Boolean = True
 
-        If bMatchCased = (bMatchCase And bMatchWholeWord) Then
+        If bMatchCase And bMatchWholeWord Then
             fr = RichTextBoxFinds.MatchCase Or RichTextBoxFinds.WholeWord
-        ElseIf bMatchCased = bMatchCase Then
+        ElseIf bMatchCase Then
             fr = RichTextBoxFinds.MatchCase
-        ElseIf bMatchCased = bMatchWholeWord Then
+        ElseIf bMatchWholeWord Then
             fr = RichTextBoxFinds.WholeWord
         Else
             fr = RichTextBoxFinds.None
