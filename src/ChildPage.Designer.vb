@@ -45,7 +45,7 @@ Partial Class ChildPage
         Me.lvRoot.Columns.Add("Class", 90, HorizontalAlignment.Left)
         Me.lvRoot.Columns.Add("Date Added", 140, HorizontalAlignment.Left)
 
-        Me.lvRootItemSorter = New ListViewItemComparer(0, SortOrder.None, 0)
+        Me.lvRootItemSorter = New ListViewItemComparer(0, SortOrder.None, ListViewItemComparer.ComparerMode.String)
         With Me.lvRootItemSorter
             Dim modes(2) As ListViewItemComparer.ComparerMode
             modes(0) = ListViewItemComparer.ComparerMode.String

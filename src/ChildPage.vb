@@ -2,7 +2,6 @@ Public Class ChildPage
 
     Private _curNodeKeys As New Collection
     Public arrNodePass As New ArrayList
-    Private _syntax As String
     Private _frmMain As CodeLibSQLVS
     Dim lvRootWidth As Integer
     Public lvRootItemSorter As ListViewItemComparer

@@ -196,7 +196,7 @@ Public Class Connect : Implements Extensibility.IDTExtensibility2
                         ' exception shows its text and exits.
                         Dim alreadyTried As Boolean = False
 
-                        While 1 = 1
+                        While True
                             Try
                                 Try
                                     ' This GUID identifies the tool window to the IDE. Keep it

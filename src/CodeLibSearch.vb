@@ -13,7 +13,6 @@ Public Class CodeLibSearch
     Public Event lvDoubleClick(ByVal sender As Object, ByVal e As EventArgs)
 
     Private lvSearchItemSorter As ListViewItemComparer
-    Private lvBookmarksItemSorter As ListViewItemComparer
     Private lvSearchPrevSortColumn As Integer
 
     Sub New()
@@ -41,7 +40,7 @@ Public Class CodeLibSearch
 
     Private Sub lvSearch_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lvSearch.KeyDown
         'raise a double click if the enter key is pressed while in the listview
-        If e.KeyCode = 13 Then 'the user pressed enter
+        If e.KeyCode = Keys.Enter Then
             ' Requires focus and at least one selected item. Handlers get Nothing as EventArgs.
             If CType(sender, ListView).Focused Then
                 If CType(sender, ListView).SelectedItems.Count > 0 Then
